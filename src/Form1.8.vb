@@ -1,0 +1,165 @@
+Partial Public Class Form1
+    Inherits JK_Bibliotekax_4.Form_Pusta
+
+    Public Sub import_SuperTacho_dodatki()
+        Dim d As Integer, plik_CSV As String
+        Dim Enc As System.Text.Encoding
+        Dim pDodatkiPlacowe_w As JK_Bibliotekax_4.JK_Struktury.DodatkiPlacowe_Class.DodatekPlacowy
+        Enc = System.Text.Encoding.GetEncoding(65001)   'Encoding.UTF8
+        ' The second assignment wins, so every layout is decoded as Windows-1250. The Polish
+        ' markers searched for below only match under the right encoding.
+        Enc = System.Text.Encoding.GetEncoding("Windows-1250")
+        pDodatkiPlacowe = Nothing
+        Dim objRead As New IO.StreamReader(OpenFileDialog1.FileName, Enc)
+        plik_CSV = objRead.ReadLine()
+        pDodatkiPlacowe_w = Nothing
+        Dim PracNazwisko As String = "", KumulacjaPrac As Double = 0
+        Dim WyplacajDataOd As Date, WyplacajDataDo As Date
+        ' This counts the value columns after the name and period columns. A header
+        ' "Nazwisko;Okres;A;B;C" gives 5 - 2 = 3.
+        Dim iLiczbaElementow_2 As Integer = plik_CSV.Split(";").Length - 2
+        Dim NaglowekKomorki() As String = New String() {}
+        ReDim NaglowekKomorki(iLiczbaElementow_2 + 2)
+        plik_CSV.Split(";").CopyTo(NaglowekKomorki, 0)
+        ' Anything but "Tak" in any case, including a missing setting, drops zero amounts.
+        Dim bImportujZeroweSkladniki As Boolean = (JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Importuj zerowe składniki płacowe (ST) <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK")
+        Dim KumulacjaWart As Double = 0
+        ' This layout is recognised only by these two markers in the first line, and it holds no
+        ' period, so the user is asked for one.
+        If (InStr(plik_CSV, "Kierowca;", vbBinaryCompare) > 0 And InStr(plik_CSV, ";Firma;", vbBinaryCompare) > 0) Then
+            'Nowy wzór SuperTacho - z jednego pliku CSV mogą pochodzić pracownicy z wielu firm
+            JK_Bibliotekax_4.Module_JK_Funkcje.oo()
+            Dim SzturkaWprowadzenieDaty As New JK_Bibliotekax_4.JK_Form_Wprowadz_Data
+            SzturkaWprowadzenieDaty.Label_Grupy.Text = "Wprowadź początek okresu"
+            SzturkaWprowadzenieDaty.DateTimePicker1.Value = Format(Now(), "yyyy-MM-01")
+            ' Cancelling falls back to the first day of the current month.
+            If (SzturkaWprowadzenieDaty.ShowDialog(Me) = DialogResult.OK) Then WyplacajDataOd = SzturkaWprowadzenieDaty.DateTimePicker1.Value Else WyplacajDataOd = Format(Now(), "yyyy-MM-01")
+            Dim SzturkaWprowadzenieDaty2 As New JK_Bibliotekax_4.JK_Form_Wprowadz_Data
+            SzturkaWprowadzenieDaty2.Label_Grupy.Text = "Wprowadź koniec okresu"
+            ' The default end is the last day of the start month. February of a leap year gives
+            ' day 29.
+            SzturkaWprowadzenieDaty2.DateTimePicker1.Value = Format(WyplacajDataOd, "yyyy-MM-" & Format(DateTime.DaysInMonth(Year(WyplacajDataOd), Month(WyplacajDataOd)), "00"))
+            If (SzturkaWprowadzenieDaty2.ShowDialog(Me) = DialogResult.OK) Then WyplacajDataDo = SzturkaWprowadzenieDaty2.DateTimePicker1.Value Else WyplacajDataDo = Format(WyplacajDataOd, "yyyy-MM-" & Format(DateTime.DaysInMonth(Year(WyplacajDataOd), Month(WyplacajDataOd)), "00"))
+            If Not IsNothing(plik_CSV) Then
+                objRead.Close()
+                ' ReadLine has already consumed the first line, so the file is reopened and read
+                ' whole from the start.
+                objRead = New IO.StreamReader(OpenFileDialog1.FileName, Enc)
+                plik_CSV = objRead.ReadToEnd()
+                If Not IsNothing(plik_CSV) Then
+                    Try
+                        ' Each "Kierowca;" marker begins one driver's block. The driver name is
+                        ' the first field right after it.
+                        Dim Komorki_3() As String = JK_Bibliotekax_4.Module_JK_Funkcje.JK_Split(plik_CSV, "Kierowca;", StringSplitOptions.RemoveEmptyEntries)
+                        Dim Komorki_4() As String
+                        Dim Str_PracownikDaneOgolne As String
+                        Dim Komorki_6() As String
+                        For d = 0 To Komorki_3.Length - 1
+                            Komorki_4 = JK_Bibliotekax_4.Module_JK_Funkcje.JK_Split(Komorki_3(d), vbCrLf, StringSplitOptions.RemoveEmptyEntries)
+                            PracNazwisko = (Komorki_4(0).Trim.Split(";"))(0)
+                            ' The allowance lines lie between "Do wypłacenia za cały okres" and
+                            ' the last "Razem do wypłacenia;".
+                            Str_PracownikDaneOgolne = Mid(Komorki_3(d), InStr(Komorki_3(d), "Do wypłacenia za cały okres", vbBinaryCompare) + Len("Do wypłacenia za cały okres")).Trim
+                            ' If "Razem do wypłacenia;" is missing, InStrRev gives 0 and Mid
+                            ' fails. The single Try then stops the remaining drivers, unlike the
+                            ' per-line Try of the other layouts.
+                            Str_PracownikDaneOgolne = Mid(Str_PracownikDaneOgolne, 1, InStrRev(Str_PracownikDaneOgolne, "Razem do wypłacenia;", -1, vbBinaryCompare) - 1).Trim
+                            Komorki_4 = JK_Bibliotekax_4.Module_JK_Funkcje.JK_Split(Str_PracownikDaneOgolne, vbCrLf, StringSplitOptions.RemoveEmptyEntries)
+                            For E = 0 To Komorki_4.Length - 1
+                                Komorki_6 = Komorki_4(E).Split(";")
+                                ' A dot is turned into a comma before CDbl, which parses with the
+                                ' current culture.
+                                KumulacjaWart = CDbl(Komorki_6(1).Trim.Replace(".", ","))
+                                ' Non-zero amounts are always kept. Zero amounts are kept only
+                                ' when the setting allows.
+                                If (bImportujZeroweSkladniki And KumulacjaWart = 0) Or KumulacjaWart <> 0 Then
+                                    pDodatkiPlacowe_w = Nothing
+                                    pDodatkiPlacowe_w.Prac_Nazwisko = PracNazwisko
+                                    pDodatkiPlacowe_w.Wyplacaj_DataOd = WyplacajDataOd
+                                    pDodatkiPlacowe_w.Wyplacaj_DataDo = WyplacajDataDo
+                                    pDodatkiPlacowe_w.Dodatek_Akronim = Komorki_6(0).Trim
+                                    pDodatkiPlacowe_w.Dodatek_Nazwa = Komorki_6(0).Trim
+                                    pDodatkiPlacowe_w.Wartosc_1 = KumulacjaWart
+                                    pDodatkiPlacowe.DodatkiPlacowe_AddNew(pDodatkiPlacowe_w)
+                                End If
+                            Next
+                        Next
+                    Catch ex As Exception
+                        Label_Ostatnio.Text = "Błąd! => " & ex.Message & vbNewLine & plik_CSV
+                    End Try
+                End If
+            End If
+            JK_Bibliotekax_4.Module_JK_Funkcje.oo()
+        ElseIf plik_CSV = "Identyfikator zewnętrzny;Kierowca;Nr delegacji;Kraj docelowy;Data;Nazwa;Kwota;Waluta;Kurs waluty;Data kursu waluty;Tabela;Kwota w PLN" Then
+            'Nowe warianty - tak jak w dokumentacji technicznej (wg. danych od Klienta) -> Nagłówek pliku: "Identyfikator zewnętrzny;Kierowca;Nr delegacji;Kraj docelowy;Data;Nazwa;Kwota;Waluta;Kurs waluty;Data kursu waluty;Tabela;Kwota w PLN"
+            'w tym przypadku - pracownicy mogą być z róznych firm
+            JK_Bibliotekax_4.Module_JK_Funkcje.oo()
+            While Not IsNothing(plik_CSV)
+                ' The header line is never imported. The loop ends when ReadLine returns Nothing.
+                plik_CSV = objRead.ReadLine()
+                If Not IsNothing(plik_CSV) Then
+                    Try
+                        Dim Naglowek_2() As String = plik_CSV.Split(";")
+                        PracNazwisko = Naglowek_2(1).Trim
+                        ' A period of "MM-yyyy" or "yyyy-MM" becomes the first of that month.
+                        ' "06-2016" gives "2016-06-01".
+                        If Naglowek_2(4).Trim.Split("-")(0).Length = 2 Then WyplacajDataOd = JK_Bibliotekax_4.Module_JK_Funkcje.JK_Data_Parse(Naglowek_2(4).Trim.Split("-")(1) & "-" & Naglowek_2(4).Trim.Split("-")(0) & "-01", "").Value Else WyplacajDataOd = JK_Bibliotekax_4.Module_JK_Funkcje.JK_Data_Parse(Naglowek_2(4).Trim.Split("-")(0) & "-" & Naglowek_2(4).Trim.Split("-")(1) & "-01", "").Value
+                        WyplacajDataDo = Format(WyplacajDataOd, "yyyy-MM-" & Format(DateTime.DaysInMonth(Year(WyplacajDataOd), Month(WyplacajDataOd)), "00"))
+                        ' The amount comes from "Kwota w PLN" with no dot-to-comma change.
+                        KumulacjaWart = CDbl(Naglowek_2(11).Trim)
+                        If (bImportujZeroweSkladniki And KumulacjaWart = 0) Or KumulacjaWart <> 0 Then
+                            pDodatkiPlacowe_w = Nothing
+                            pDodatkiPlacowe_w.Prac_Nazwisko = PracNazwisko
+                            pDodatkiPlacowe_w.Wyplacaj_DataOd = WyplacajDataOd
+                            pDodatkiPlacowe_w.Wyplacaj_DataDo = WyplacajDataDo
+                            ' The acronym is the name up to its first space. A name without a
+                            ' space gives an empty acronym.
+                            pDodatkiPlacowe_w.Dodatek_Akronim = Mid(Naglowek_2(5), 1, InStr(Naglowek_2(5), " ", vbBinaryCompare)).Trim
+                            pDodatkiPlacowe_w.Dodatek_Nazwa = Naglowek_2(5)
+                            pDodatkiPlacowe_w.Wartosc_1 = KumulacjaWart
+                            pDodatkiPlacowe.DodatkiPlacowe_AddNew(pDodatkiPlacowe_w)
+                        End If
+                    Catch ex As Exception
+                        ' Each failing line overwrites the label, so only the last error stays
+                        ' visible.
+                        Label_Ostatnio.Text = "Błąd! => " & ex.Message & vbNewLine & plik_CSV
+                    End Try
+                End If
+            End While
+            JK_Bibliotekax_4.Module_JK_Funkcje.oo()
+        Else
+            'Stare warianty
+            While Not IsNothing(plik_CSV)
+                plik_CSV = objRead.ReadLine()
+                If Not IsNothing(plik_CSV) Then
+                    Try
+                        Dim Komorki As String() = plik_CSV.Split(";")
+                        PracNazwisko = Komorki(0).Trim
+                        'Wzór1: '1 Suma;2016.06;1900,11;0,00;0,00;;
+                        If Komorki(1).Trim.Split(".")(0).Length = 2 Then WyplacajDataOd = JK_Bibliotekax_4.Module_JK_Funkcje.JK_Data_Parse(Komorki(1).Trim.Split(".")(1) & "-" & Komorki(1).Trim.Split(".")(0) & "-01", "").Value Else WyplacajDataOd = JK_Bibliotekax_4.Module_JK_Funkcje.JK_Data_Parse(Komorki(1).Trim.Split(".")(0) & "-" & Komorki(1).Trim.Split(".")(1) & "-01", "").Value
+                        WyplacajDataDo = Format(WyplacajDataOd, "yyyy-MM-" & Format(DateTime.DaysInMonth(Year(WyplacajDataOd), Month(WyplacajDataOd)), "00"))
+                        ' The loop runs over the header's column count. A shorter data line
+                        ' throws, and only that line is skipped.
+                        For d = 0 To iLiczbaElementow_2 - 1
+                            KumulacjaWart = CDbl(Komorki(d + 2).Trim)
+                            If (bImportujZeroweSkladniki And KumulacjaWart = 0) Or KumulacjaWart <> 0 Then
+                                pDodatkiPlacowe_w = Nothing
+                                pDodatkiPlacowe_w.Prac_Nazwisko = PracNazwisko
+                                pDodatkiPlacowe_w.Wyplacaj_DataOd = WyplacajDataOd
+                                pDodatkiPlacowe_w.Wyplacaj_DataDo = WyplacajDataDo
+                                ' The component name is taken from the matching header column.
+                                pDodatkiPlacowe_w.Dodatek_Akronim = NaglowekKomorki(d + 2)
+                                pDodatkiPlacowe_w.Dodatek_Nazwa = NaglowekKomorki(d + 2)
+                                pDodatkiPlacowe_w.Wartosc_1 = KumulacjaWart
+                                pDodatkiPlacowe.DodatkiPlacowe_AddNew(pDodatkiPlacowe_w)
+                            End If
+                        Next
+                    Catch ex As Exception
+                        Label_Ostatnio.Text = "Błąd! => " & ex.Message & vbNewLine & plik_CSV
+                    End Try
+                End If
+            End While
+        End If
+    End Sub
+
+End Class
