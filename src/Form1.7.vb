@@ -10,7 +10,7 @@ Partial Public Class Form1
     ''' already be set. Opening and reading the file happen before either Try, so an error there
     ''' goes to the caller and no message is shown here.
     ''' </summary>
-    Sub import_4Trans_dodatki()
+    Sub import_4Trans_dodatki(Optional Ustawienie_Zerowych As String = "Importuj zerowe składniki płacowe (4T) <Tak/Nie>")
         Dim xn As Object
         Dim xElem As XmlElement
         Dim PracID As String = ""
@@ -33,7 +33,7 @@ Partial Public Class Form1
         ' Only "TAK" in any case, with spaces around it, turns a setting on. Any other value
         ' leaves it off.
         Dim Rejestr_ZaokrT_Atrb_Dodatki_Format As Boolean = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Zaokrąglaj wartości (atrybutów i dodatków) do dwóch miejsc po przecinku <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK"
-        Dim Rejestr_Import_ZeroweSkP As Boolean = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Importuj zerowe składniki płacowe (4T) <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK"
+        Dim Rejestr_Import_ZeroweSkP As Boolean = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj(Ustawienie_Zerowych, False).ToString.Trim.ToUpper = "TAK"
 
         ' Upper-cased because it is compared with upper-cased tag names below. "NAZWISKO_IMIE"
         ' means the identifier is the surname and first name instead of a code tag.

@@ -178,10 +178,10 @@ Partial Public Class Form1
         'SuperTacho..
         'Kodowanie Windows-1250, CRLF, separator "Tab".
         'Id-kasta;Nazwisko;Imię;MM.RRRR ;ZaliczDniNiewyk_(Ubezp) ; => Tutaj alfanumeryczna nazwa (bez polskich znaków !) atrybutu ...
-        Dim _Enkodig_Tekstu_UTF8 As System.Text.Encoding = Text.Encoding.GetEncoding(65001)
+        Dim _Enkodig_Tekstu_UTF8 As System.Text.Encoding = System.Text.Encoding.GetEncoding(65001)
 
         ' The encoding is replaced before use, so the file is read as Windows-1250.
-        _Enkodig_Tekstu_UTF8 = Text.Encoding.GetEncoding("Windows-1250")
+        _Enkodig_Tekstu_UTF8 = System.Text.Encoding.GetEncoding("Windows-1250")
 
         pAtrybutyPlacowe = New JK_Bibliotekax_4.JK_Struktury.AtrybutyPlacowe_Class
 
