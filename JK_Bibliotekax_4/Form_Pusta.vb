@@ -33,6 +33,7 @@ Public Class Form_Pusta
         TS_Gorny.Items.AddRange(New ToolStripItem() {TSL_Firma, TSCB_Wielofirmowosc, TSB_Opcje})
 
         TSL_Status.Spring = True
+        SS_Dolny.Font = New Font("Microsoft Sans Serif", 8.25!)
         TSL_Status.TextAlign = ContentAlignment.MiddleLeft
         TS_ProgressBar.Visible = False
         TS_ProgressBar.Size = New Size(200, 16)
@@ -144,11 +145,9 @@ Public Class Form_Opcje
         DGV_Opcje.Columns.Add("Parametr", "Parametr")
         DGV_Opcje.Columns.Add("Wartosc", "Wartość")
         DGV_Opcje.Columns("Grupa").ReadOnly = True
-        DGV_Opcje.Columns("Grupa").Width = 90
+        DGV_Opcje.Columns("Grupa").Width = 85
         DGV_Opcje.Columns("Parametr").ReadOnly = True
-        DGV_Opcje.Columns("Parametr").Width = 330
-        DGV_Opcje.Columns("Parametr").DefaultCellStyle.WrapMode = DataGridViewTriState.True
-        DGV_Opcje.AutoSizeRowsMode = DataGridViewAutoSizeRowsMode.AllCells
+        DGV_Opcje.Columns("Parametr").Width = 390
         DGV_Opcje.Columns("Wartosc").AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
         DGV_Opcje.Location = New Point(8, 34)
         DGV_Opcje.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
@@ -179,7 +178,7 @@ Public Class Form_Opcje
             Dim i As Integer = DGV_Opcje.Rows.Add(P.Grupa, P.Nazwa, Wartosc)
             Dim Wiersz As DataGridViewRow = DGV_Opcje.Rows(i)
             Wiersz.Tag = Wartosc
-            If P.Opis <> "" Then Wiersz.Cells("Parametr").ToolTipText = P.Opis
+            Wiersz.Cells("Parametr").ToolTipText = P.Nazwa & If(P.Opis <> "", vbCrLf & P.Opis, "")
             If P.Dozwolone IsNot Nothing AndAlso P.Dozwolone.Length > 0 Then
                 Dim Lista As New DataGridViewComboBoxCell
                 Lista.Items.AddRange(P.Dozwolone)

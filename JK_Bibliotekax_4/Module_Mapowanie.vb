@@ -47,8 +47,6 @@ Public Class JK_Form_Mapowanie_slim
     Public Mapowania_Akronim_Bazy As String = ""
     Public Mapowania_Format As String = ""
     Public Mapowania_Symbol As String = ""
-    ''' <summary>Application name saved with the mappings; empty => the owner form's assembly, else the entry assembly.</summary>
-    Public Mapowania_Aplikacja As String = ""
     Public Wartosci_Gora As New List(Of String)
     Public Wartosci_Dol As New List(Of String)
 
@@ -108,11 +106,9 @@ Public Class JK_Form_Mapowanie_slim
         Siatka.BackgroundColor = Color.White
     End Sub
 
+    ''' <summary>The running program's assembly name, the one its reading filters by (My.Application.Info.AssemblyName).</summary>
     Private Function Aplikacja() As String
-        If Mapowania_Aplikacja <> "" Then Return Mapowania_Aplikacja
-        If Owner IsNot Nothing Then Return Owner.GetType().Assembly.GetName().Name
-        Dim Wejscie As Reflection.Assembly = Reflection.Assembly.GetEntryAssembly()
-        Return If(Wejscie IsNot Nothing, Wejscie.GetName().Name, "")
+        Return Reflection.Assembly.GetEntryAssembly().GetName().Name
     End Function
 
     Private Sub Dodaj_Parametry(Polecenie As SqlCommand)

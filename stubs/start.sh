@@ -15,17 +15,17 @@ PIDFILE=$DIR/bin/listener.$PORT.pid
 PGVER=$(ls /usr/lib/postgresql | sort -n | tail -1)
 
 # --- PostgreSQL ---------------------------------------------------------------
-if ! pg_lsclusters -h | awk -v v="$PGVER" '$1 == v && $2 == "main"' | grep -q .; then
-    pg_createcluster "$PGVER" main >/dev/null
-fi
-if ! pg_ctlcluster "$PGVER" main status >/dev/null 2>&1; then
+if ! pg_isready -q -h 127.0.0.1 -p 5432; then
+    if [ -z "$(pg_lsclusters -h | awk -v v="$PGVER" '$1 == v && $2 == "main"')" ]; then
+        pg_createcluster "$PGVER" main >/dev/null
+    fi
     pg_ctlcluster "$PGVER" main start
 fi
 for _ in $(seq 1 60); do
     pg_isready -q -h 127.0.0.1 -p 5432 && break
     sleep 0.5
 done
-pg_isready -h 127.0.0.1 -p 5432 >/dev/null
+pg_isready -q -h 127.0.0.1 -p 5432 || { echo "PostgreSQL did not start" >&2; exit 1; }
 
 # --- stop the old listener (it holds connections to the databases) -------------
 if [ -f "$PIDFILE" ]; then

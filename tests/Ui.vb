@@ -13,7 +13,7 @@ Public Module Ui
 
     Private Gospodarz As Form
     Private Zegar As Windows.Forms.Timer
-    ''' <summary>Texts of the messages (JK_Komunikat) shown since the test began; each was answered OK.</summary>
+    ''' <summary>The messages shown since the test began ("title | text" of JK_Komunikat, the text of MsgBox), each answered OK.</summary>
     Public ReadOnly Komunikaty As New List(Of String)
     ''' <summary>Answers for the other dialogs, tried in order; one returns True when it answered the form.</summary>
     Public ReadOnly Odpowiedzi As New List(Of Func(Of Form, Boolean))
@@ -54,7 +54,11 @@ Public Module Ui
         For Each Okno As Form In Application.OpenForms.Cast(Of Form).ToList
             If Not (Okno.Visible AndAlso Okno.Modal) Then Continue For
             If TypeOf Okno Is JK_Form_Komunikat Then
-                Komunikaty.Add(CType(Okno, JK_Form_Komunikat).TB_Tekst.Text)
+                Komunikaty.Add(Okno.Text & " | " & CType(Okno, JK_Form_Komunikat).TB_Tekst.Text)
+                Okno.DialogResult = DialogResult.OK
+            ElseIf Okno.GetType.Name = "MessageBoxForm" Then
+                ' MsgBox: Mono's message box form keeps its text in a field of its own.
+                Komunikaty.Add(Okno.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Okno).ToString)
                 Okno.DialogResult = DialogResult.OK
             Else
                 For Each Odpowiedz In Odpowiedzi.ToList

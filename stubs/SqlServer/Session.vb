@@ -3,6 +3,7 @@
 Imports System.IO
 Imports System.Net.Sockets
 Imports System.Text
+Imports System.Text.RegularExpressions
 Imports Npgsql
 
 Friend Class Session
@@ -33,6 +34,7 @@ Friend Class Session
                     Case 1 : Send(Batch(msg))
                     Case 3 : Send(Rpc(msg))
                     Case 6   ' attention: everything was already answered, acknowledge it
+                        Log("attention")
                         Dim t As New TokenWriter()
                         t.Done(&HFD, &H20)
                         Send(t.ToArray())
@@ -154,7 +156,13 @@ Friend Class Session
 
     ''' <summary>The reset flag of a pooled connection: drop an open transaction.</summary>
     Private Sub ResetConnection()
-        If inTransaction Then RunPlain("ROLLBACK") : inTransaction = False
+        If Not inTransaction Then Return
+        inTransaction = False
+        Try
+            RunPlain("ROLLBACK")
+        Catch ex As NpgsqlException
+            Log("reset: " & ex.Message)
+        End Try
     End Sub
 
     ' ---- requests ----
@@ -177,8 +185,8 @@ Friend Class Session
                 r.ReadByte()   ' status flags
                 values.Add(TdsValues.ReadValue(r))
             End While
-        Catch ex As NotSupportedException
-            Return ErrorAnswer(&HFE, 50000, 16, ex.Message)
+        Catch ex As Exception
+            Return ErrorAnswer(&HFE, 50000, 16, "Bad parameter: " & ex.Message)
         End Try
 
         Dim prms As New List(Of NpgsqlParameter)
@@ -219,6 +227,8 @@ Friend Class Session
                     For Each p In prms
                         cmd.Parameters.Add(If(statements.Count = 1, p, p.Clone()))
                     Next
+                    ' rows of INSERT/UPDATE/DELETE ... RETURNING count as affected rows (ExecuteNonQuery)
+                    Dim curCmd = If(Regex.IsMatch(statement, "^\s*(insert|update|delete|merge)\b", RegexOptions.IgnoreCase), &HC3, &HC1)
                     Using rd = cmd.ExecuteReader()
                         Dim results = 0
                         Do
@@ -234,7 +244,7 @@ Friend Class Session
                                     cols.Add(New TdsColumn(rd.GetName(i), rd.GetFieldType(i), rows, i))
                                 Next
                                 t.Result(cols, rows)
-                                t.Done(doneToken, &H11, &HC1, rows.Count)   ' MORE | COUNT, SELECT
+                                t.Done(doneToken, &H11, curCmd, rows.Count)   ' MORE | COUNT
                                 results += 1
                             End If
                         Loop While rd.NextResult()
@@ -244,8 +254,7 @@ Friend Class Session
                     End Using
                 End Using
             Next
-        Catch ex As Exception When TypeOf ex Is NpgsqlException OrElse TypeOf ex Is InvalidCastException OrElse
-                                   TypeOf ex Is OverflowException OrElse TypeOf ex Is InvalidOperationException
+        Catch ex As Exception
             Log("error: " & ex.Message)
             Return ErrorAnswer(If(inProc, &HFE, &HFD), ex, t)
         End Try

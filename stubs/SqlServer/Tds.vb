@@ -110,7 +110,7 @@ Friend Class TdsColumn
             Case Else
                 Kind = "S"c
                 For Each r In rows
-                    If r(index) IsNot DBNull.Value Then
+                    If r(index) IsNot Nothing AndAlso r(index) IsNot DBNull.Value Then
                         Dim s = AsText(r(index))
                         r(index) = s
                         If s.Length > 4000 Then Plp = True
@@ -221,7 +221,8 @@ Friend Module TdsValues
                 If type = &H29 Then Return New TimeSpan(time)
                 Dim d = New DateTime(ReadUInt(r, 3) * TimeSpan.TicksPerDay + time)
                 If type = &H2A Then Return d
-                Return New DateTimeOffset(d, TimeSpan.Zero).ToOffset(TimeSpan.FromMinutes(r.ReadInt16()))
+                r.ReadInt16()   ' the offset: the value itself is in UTC, which is what timestamptz takes
+                Return New DateTimeOffset(d, TimeSpan.Zero)
             Case &HE7, &HEF, &HA7, &HAF, &HA5, &HAD                  ' NVARCHAR, NCHAR, VARCHAR, CHAR, VARBINARY, BINARY
                 Dim max = r.ReadUInt16()
                 If type <> &HA5 AndAlso type <> &HAD Then r.ReadBytes(5)
