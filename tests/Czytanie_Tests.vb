@@ -258,7 +258,6 @@ Public Class Czytanie_Tests
         Dim P = Plik_4T(Kierowca_4T("1", "Jan", "Kowalski", "K001", Dzien_4T("2026-03-02", "P", "06:00", "16:00", "cp_jazda", "120", "cp_nowa", "30")))
         Run(Sub()
                 Dim F = Otworz_Form1()
-                Baza("DELETE FROM JK_Mapowania_Elem; DELETE FROM JK_Mapowania")
                 Wczytaj(F, P)
                 Assert.Equal({"CP_JAZDA", Brak_Strefy & vbNewLine & " [CP_NOWA]"}, Kolumna(F, "strefa"))
                 Odpowiedz_Na(Of JK_Form_Mapowanie_slim)(Sub(m)

@@ -80,7 +80,7 @@ Public Module Ui
         Odpowiedzi.Add(Odpowiedz)
     End Sub
 
-    ''' <summary>A clean start for a test: its own settings (connection to the stand-in, the sample company), no answers left.</summary>
+    ''' <summary>A clean start for a test: its own settings (connection to the stand-in, the sample company), no mappings, no answers left.</summary>
     Public Sub Nowy_Test()
         Komunikaty.Clear()
         Odpowiedzi.Clear()
@@ -91,6 +91,7 @@ Public Module Ui
         JK_Rejestry.Rejestr_Zapisz("Serwer_Haslo", Polaczenie.Password, False)
         JK_Rejestry.Rejestr_Zapisz("Ostatnia firma", "CDN_Firma_Demo", False)
         Module_JK_Licencja._Czy_Wersja_Demo = True
+        Baza("DROP TABLE IF EXISTS JK_Mapowania_Elem; DROP TABLE IF EXISTS JK_Mapowania")
     End Sub
 
     ''' <summary>Form1 as the program starts it: created, then shown (Me_Load).</summary>
