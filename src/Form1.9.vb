@@ -147,7 +147,7 @@ Partial Public Class Form1
                                     _lAtrybutPlacowy.Wartosc = IIf(_Zaokraglaj_Wartosci = True, Math.Round(CDbl(_DataRow_XLS(_DataColumn.ColumnName).Replace(".", ",")), 2, MidpointRounding.AwayFromZero), CDbl(_DataRow_XLS(_DataColumn.ColumnName).Replace(".", ",")))
                                 End If
                                 _lAtrybutPlacowy.Atrybut_Nazwa = _DataColumn.ColumnName
-                                _lAtrybutPlacowy.Atrybut_Nazwa = _DataColumn.ColumnName
+                                _lAtrybutPlacowy.Atrybut_Opis = _DataColumn.ColumnName
                                 ' False converts to 0 here. Non-zero values are always added,
                                 ' while zeros are added only when the registry flag is "TAK". And
                                 ' binds tighter than Or.

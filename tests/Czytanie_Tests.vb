@@ -1,6 +1,3 @@
-Imports JK_Bibliotekax_4
-Imports JK_Import_KiP_Kierowcy
-
 ''' <summary>Jobs 6-11: reading each source and type into the grid, the mapping, and the readers' rules.</summary>
 Public Class Czytanie_Tests
 

@@ -1,6 +1,3 @@
-Imports JK_Bibliotekax_4
-Imports JK_Import_KiP_Kierowcy
-
 ''' <summary>Jobs 1-5: start, company switch, source and type, payroll list, the program's settings.</summary>
 Public Class Start_Tests
 

@@ -1,7 +1,5 @@
 Imports System.Reflection
 Imports System.Threading
-Imports JK_Bibliotekax_4
-Imports JK_Import_KiP_Kierowcy
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 

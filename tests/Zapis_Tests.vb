@@ -1,6 +1,3 @@
-Imports JK_Bibliotekax_4
-Imports JK_Import_KiP_Kierowcy
-
 ''' <summary>Jobs 12-17: "Rozpocznij import" for each type, its settings, and the demo refusal.</summary>
 Public Class Zapis_Tests
 

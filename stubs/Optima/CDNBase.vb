@@ -1,10 +1,6 @@
 ' Stand-in for Optima's COM libraries.
 ' CDNBase: logging in to a company, sessions, the generic collection and the
 ' bookkeeping that lets Session.Save write what the session added or changed.
-Option Strict On
-
-Imports System.Data
-Imports System.Data.SqlClient
 
 Namespace CDNBase
 

@@ -1,8 +1,5 @@
 ' Stand-in for Optima's COM libraries.
 ' CDNPrac: employees with their pay components (and their history), attributes and per-diems.
-Option Strict On
-
-Imports System.Data
 Imports CDNBase
 
 Namespace CDNPrac

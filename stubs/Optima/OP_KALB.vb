@@ -1,9 +1,6 @@
 ' Stand-in for Optima's COM libraries.
 ' OP_KALB2Lib: attribute classes, employees' attributes and their history.
 ' OP_KALBLib: working time summaries (held in memory only; nothing is saved).
-Option Strict On
-
-Imports System.Data
 Imports CDNBase
 
 Namespace OP_KALB2Lib

@@ -1,8 +1,5 @@
 ' Stand-in for Optima's COM libraries.
 ' Dictionary objects (pay component types, document definitions) and a history entry's source.
-Option Strict On
-
-Imports System.Data
 Imports CDNBase
 
 Namespace CDNPlcfg
