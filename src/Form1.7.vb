@@ -10,6 +10,7 @@ Partial Public Class Form1
     ''' already be set. Opening and reading the file happen before either Try, so an error there
     ''' goes to the caller and no message is shown here.
     ''' </summary>
+    ''' <param name="Ustawienie_Zerowych">The setting that keeps zero amounts (the attribute reader passes its own).</param>
     Sub import_4Trans_dodatki(Optional Ustawienie_Zerowych As String = "Importuj zerowe składniki płacowe (4T) <Tak/Nie>")
         Dim xn As Object
         Dim xElem As XmlElement
