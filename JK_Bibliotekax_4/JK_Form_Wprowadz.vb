@@ -8,10 +8,7 @@ Public Class JK_Form_Wprowadz
     Public Button_Anuluj As New Button
 
     Public Sub New()
-        Text = "Wprowadź wartość"
-        FormBorderStyle = FormBorderStyle.FixedDialog
-        MaximizeBox = False
-        MinimizeBox = False
+        Ustaw_Dialog(Me, "Wprowadź wartość", Button_OK, Button_Anuluj)
         ShowInTaskbar = False
         StartPosition = FormStartPosition.CenterParent
         ClientSize = New Size(340, 110)
@@ -19,15 +16,7 @@ Public Class JK_Form_Wprowadz
         Label.AutoSize = True
         Label.Location = New Point(12, 12)
         Label.Text = "Wartość:"
-        Button_OK.Text = "OK"
-        Button_OK.DialogResult = DialogResult.OK
-        Button_Anuluj.Text = "Anuluj"
-        Button_Anuluj.DialogResult = DialogResult.Cancel
-        Button_OK.Size = New Size(85, 26)
-        Button_Anuluj.Size = New Size(85, 26)
         Controls.AddRange(New Control() {Label, TextBox, Button_OK, Button_Anuluj})
-        AcceptButton = Button_OK
-        CancelButton = Button_Anuluj
         Rozmiesc()
     End Sub
 
@@ -59,10 +48,7 @@ Public Class JK_Form_Wprowadz_Data
     Public Button_Anuluj As New Button
 
     Public Sub New()
-        Text = "Wprowadź datę"
-        FormBorderStyle = FormBorderStyle.FixedDialog
-        MaximizeBox = False
-        MinimizeBox = False
+        Ustaw_Dialog(Me, "Wprowadź datę", Button_OK, Button_Anuluj)
         ShowInTaskbar = False
         StartPosition = FormStartPosition.CenterParent
         ClientSize = New Size(300, 110)
@@ -72,15 +58,29 @@ Public Class JK_Form_Wprowadz_Data
         Label_Grupy.Text = "Data:"
         DateTimePicker1.Format = DateTimePickerFormat.Short
         DateTimePicker1.SetBounds(12, 36, 276, 22)
-        Button_OK.Text = "OK"
-        Button_OK.DialogResult = DialogResult.OK
-        Button_Anuluj.Text = "Anuluj"
-        Button_Anuluj.DialogResult = DialogResult.Cancel
-        Button_Anuluj.SetBounds(203, 72, 85, 26)
-        Button_OK.SetBounds(110, 72, 85, 26)
+        Button_Anuluj.Location = New Point(203, 72)
+        Button_OK.Location = New Point(110, 72)
         Controls.AddRange(New Control() {Label_Grupy, DateTimePicker1, Button_OK, Button_Anuluj})
-        AcceptButton = Button_OK
-        CancelButton = Button_Anuluj
     End Sub
 
 End Class
+
+''' <summary>What the library's small dialogs share: a fixed frame, the title, and OK / Anuluj answering the dialog.</summary>
+Friend Module Okna_Dialogowe
+
+    Friend Sub Ustaw_Dialog(Okno As Form, Tytul As String, OK As Button, Anuluj As Button)
+        Okno.Text = Tytul
+        Okno.FormBorderStyle = FormBorderStyle.FixedDialog
+        Okno.MaximizeBox = False
+        Okno.MinimizeBox = False
+        OK.Text = "OK"
+        OK.DialogResult = DialogResult.OK
+        OK.Size = New Size(85, 26)
+        Anuluj.Text = "Anuluj"
+        Anuluj.DialogResult = DialogResult.Cancel
+        Anuluj.Size = New Size(85, 26)
+        Okno.AcceptButton = OK
+        Okno.CancelButton = Anuluj
+    End Sub
+
+End Module

@@ -133,10 +133,7 @@ Public Class JK_Form_Polaczenie
     Public Button_Anuluj As New Button
 
     Public Sub New()
-        Text = "Połączenie z serwerem SQL"
-        FormBorderStyle = FormBorderStyle.FixedDialog
-        MaximizeBox = False
-        MinimizeBox = False
+        Ustaw_Dialog(Me, "Połączenie z serwerem SQL", Button_OK, Button_Anuluj)
         StartPosition = FormStartPosition.CenterScreen
         ClientSize = New Size(400, 250)
 
@@ -153,15 +150,9 @@ Public Class JK_Form_Polaczenie
         TB_Haslo.UseSystemPasswordChar = True
         Label_Blad.ForeColor = Color.DarkRed
         Label_Blad.SetBounds(12, Y, 374, 250 - Y - 48)
-        Button_OK.Text = "OK"
-        Button_OK.DialogResult = DialogResult.OK
-        Button_OK.SetBounds(206, 212, 85, 26)
-        Button_Anuluj.Text = "Anuluj"
-        Button_Anuluj.DialogResult = DialogResult.Cancel
-        Button_Anuluj.SetBounds(301, 212, 85, 26)
+        Button_OK.Location = New Point(206, 212)
+        Button_Anuluj.Location = New Point(301, 212)
         Controls.AddRange(New Control() {Label_Blad, Button_OK, Button_Anuluj})
-        AcceptButton = Button_OK
-        CancelButton = Button_Anuluj
     End Sub
 
     Private Sub CB_Windows_CheckedChanged(sender As Object, e As EventArgs) Handles CB_Windows.CheckedChanged
