@@ -80,11 +80,14 @@ Partial Public Class Form1
             polaczenieOLE.Open()
             Dim poleceniOLE As New OleDb.OleDbCommand(strSELECT_XLS, polaczenieOLE)
             Dim adapterOLE As New OleDb.OleDbDataAdapter(poleceniOLE)
-            adapterOLE.Fill(tabela)
-            adapterOLE.Dispose()
-            poleceniOLE.Dispose()
-            polaczenieOLE.Close()
-            polaczenieOLE.Dispose()
+            Try
+                adapterOLE.Fill(tabela)
+            Finally
+                adapterOLE.Dispose()
+                poleceniOLE.Dispose()
+                polaczenieOLE.Close()
+                polaczenieOLE.Dispose()
+            End Try
 
 
 #Region "Przegrucowanie pliku XLS"
@@ -93,8 +96,8 @@ Partial Public Class Form1
                 Dim pNumer_Licencji_nowe_pole As String = ""
                 Dim pNazwisko_nowe_pole As String = ""
                 Dim pImie_nowe_pole As String = ""
-                ' These stay at the current moment, time included, if the month dialog is
-                ' cancelled.
+                ' These are set from the month dialog. Cancelling it stops the import with nothing
+                ' read.
                 Dim pDataOd_nowe_pole As DateTime = Now
                 Dim pDataDo_nowe_pole As DateTime = Now
 
@@ -121,6 +124,8 @@ Partial Public Class Form1
                             ' first day plus one month minus one day. For month 02 in a leap year
                             ' this gives day 29.
                             pDataDo_nowe_pole = .TextBox.Text.Split("-")(0) & "-" & .TextBox.Text.Split("-")(1) & "-" & Format(pDataOd_nowe_pole.AddMonths(1).AddDays(-1).Day, "00")
+                        Else
+                            Exit Sub
                         End If
                     End With
                 End If
@@ -142,8 +147,8 @@ Partial Public Class Form1
 
                         ' Identifying columns are skipped, compared without regard to case. The
                         ' list is the same for every file type, so any other extra column is
-                        ' imported as a supplement.
-                        If pColumn.ColumnName.ToUpper <> "Kierowca".ToUpper And pColumn.ColumnName.ToUpper <> "Nazwa kierowcy".ToUpper And pColumn.ColumnName.ToUpper <> "Miesiąc".ToUpper And pColumn.ColumnName.ToUpper <> "Typ umowy".ToUpper And pColumn.ColumnName.ToUpper <> "Typ".ToUpper And pColumn.ColumnName.ToUpper <> "Nazwa".ToUpper And pColumn.ColumnName.ToUpper <> "Ilość".ToUpper And pColumn.ColumnName.ToUpper <> "Stawka".ToUpper And pColumn.ColumnName.ToUpper <> "Waluta".ToUpper And pColumn.ColumnName.ToUpper <> "Kurs".ToUpper And pColumn.ColumnName.ToUpper <> "Data kursu".ToUpper Then
+                        ' imported as a supplement. An empty cell adds no supplement.
+                        If pColumn.ColumnName.ToUpper <> "Kierowca".ToUpper And pColumn.ColumnName.ToUpper <> "Nazwa kierowcy".ToUpper And pColumn.ColumnName.ToUpper <> "Miesiąc".ToUpper And pColumn.ColumnName.ToUpper <> "Typ umowy".ToUpper And pColumn.ColumnName.ToUpper <> "Typ".ToUpper And pColumn.ColumnName.ToUpper <> "Nazwa".ToUpper And pColumn.ColumnName.ToUpper <> "Ilość".ToUpper And pColumn.ColumnName.ToUpper <> "Stawka".ToUpper And pColumn.ColumnName.ToUpper <> "Waluta".ToUpper And pColumn.ColumnName.ToUpper <> "Kurs".ToUpper And pColumn.ColumnName.ToUpper <> "Data kursu".ToUpper AndAlso Not IsDBNull(pClickedXLS.Item(pColumn.ColumnName)) Then
 
                             pDodatek = New DodatkiPlacowe_Class.DodatekPlacowy
 
@@ -168,8 +173,8 @@ Partial Public Class Form1
                                 pDodatek.Wartosc_1 = IIf(pZaokraglac, Math.Round(pClickedXLS.Item(pColumn.ColumnName), 2, MidpointRounding.AwayFromZero), pClickedXLS.Item(pColumn.ColumnName))
                             Else
                                 ' Text values are converted by CDbl with the current culture, so
-                                ' dots are first turned into commas. An empty cell or non-numeric
-                                ' text throws, which stops the whole import.
+                                ' dots are first turned into commas. Non-numeric text throws, which
+                                ' stops the whole import.
                                 pDodatek.Wartosc_1 = IIf(pZaokraglac, Math.Round(CDbl(pClickedXLS.Item(pColumn.ColumnName).Replace(".", ",")), 2, MidpointRounding.AwayFromZero), CDbl(pClickedXLS.Item(pColumn.ColumnName).Replace(".", ",")))
                             End If
                             pDodatek.Dodatek_Akronim = pColumn.ColumnName

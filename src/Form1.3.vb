@@ -401,13 +401,14 @@ Partial Public Class Form1
 
                 Try
                     ' Format: "SYMBOL;Country" entries joined by '#', e.g.
-                    ' "CH;Szwajcaria#A;Austria". Each entry must contain ';'. An entry without
-                    ' it, or a repeated symbol, throws before any row is added, and the error
-                    ' is shown by the Catch below.
+                    ' "CH;Szwajcaria#A;Austria". Empty entries (an empty list, a trailing '#')
+                    ' are skipped. Each other entry must contain ';'. An entry without it, or a
+                    ' repeated symbol, throws before any row is added, and the error is shown
+                    ' by the Catch below.
                     Dim Rejestr As String = Rejestr_Odczytaj("Lista krajów do importu Atrybutów (np. CH;Szwajcaria#A;Austria#B;Belgia# ...)", False).ToString
 
                     Dim diety As New Dictionary(Of String, String)
-                    For Each Kraj In Rejestr.Split("#")
+                    For Each Kraj In Rejestr.Split({"#"c}, StringSplitOptions.RemoveEmptyEntries)
                         ' Both symbol and country are stored upper-cased.
                         diety.Add(Kraj.Split(";")(0).Trim.ToUpper, Kraj.Split(";")(1).Trim.ToUpper)
                     Next

@@ -108,7 +108,7 @@ Partial Public Class Form1
 
                      Catch ex As Exception
                         row("status") = "pominięto!" & vbNewLine & ex.Message
-                        JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis("#CBłąd! " & row("Pracownik").ToString.Trim & " data od: " & Format(CDate(row("data od")), "yyyy-MM-dd") & " data do: " & Format(CDate(row("data do")), "yyyy-MM-dd") & " - pominięto! " & vbNewLine & ex.Message, False, "", False, False)
+                        JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis("#CBłąd! " & row("Pracownik").ToString.Trim & " data od: " & row("data od").ToString & " data do: " & row("data do").ToString & " - pominięto! " & vbNewLine & ex.Message, False, "", False, False)
                      End Try
 
                   Next
@@ -219,8 +219,8 @@ Partial Public Class Form1
                      If Tabela_Pracow.Rows.Count > 0 Then
 
                         Dim Nieobecnosc_Nazwa As String = row("nieobecność")
-                        If Slownik_MapEtatow.ContainsKey(Nieobecnosc_Nazwa) = True Then
-                           Nieobecnosc_Nazwa = Slownik_MapEtatow(Nieobecnosc_Nazwa)
+                        If Slownik_MapEtatow.ContainsKey(Nieobecnosc_Nazwa.Trim.ToUpper) = True Then
+                           Nieobecnosc_Nazwa = Slownik_MapEtatow(Nieobecnosc_Nazwa.Trim.ToUpper)
                         End If
 
                         Dim Tabela_Nieobecnosc As DataTable = JK_Bibliotekax_4.Module_JK_Tabele.Tabela_Select("TNB_TnbId, TNB_Akronim, TNB_Nazwa", "CDN.TypNieobec", "TNB_Nieaktywny=0 and rtrim(" & _Pobierz_Nazwy_Akronimy & ") = '" & Nieobecnosc_Nazwa.Replace("'", "''") & "'", "TNB_Nazwa", False, 0)
@@ -369,6 +369,7 @@ Partial Public Class Form1
                            JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis(Atrybut.Prac_Nazwisko.Trim & " wyplacaj od: " & Format(Atrybut.Wyplacaj_DataOd, "yyyy-MM-dd") & " wyplacaj do: " & Format(Atrybut.Wyplacaj_DataDo, "yyyy-MM-dd") & " - zaimportowano.", False, "", False, False)
                            JK_Module_Optima.JK_OPT_Sesja = JK_Module_Optima.JK_OPT_Login.CreateSession
                         Catch ex As Exception
+                           JK_Module_Optima.JK_OPT_Sesja = JK_Module_Optima.JK_OPT_Login.CreateSession
                            JK_Bibliotekax_4.Module_LOG.LOG_Zapisz_do_LOGu("Błąd! => (Zapis_Danych - RB_Atrybuty) szukany PRA_Kod = '" & Atrybut.Prac_Nazwisko.Trim & "' " & ex.Message, "", "Ścieżka do plików LOG")
                            JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis("#Pbrak atrybutu w Optimie  " & Atrybut.Atrybut_Nazwa & " - pominięto!", False, "", False, False)
                         End Try
@@ -418,13 +419,13 @@ Partial Public Class Form1
                      Dim Pracownicy_Optima_Rows() As DataRow
 
                      If RB_Nazwisko.Checked = True Then
-                        Pracownicy_Optima_Rows = Pracownicy_Optima.Select("trim(PRI_Nazwisko) + ' ' + trim(PRI_Imie1) = '" & row("pracownik").ToString.Trim & "'")
+                        Pracownicy_Optima_Rows = Pracownicy_Optima.Select("trim(PRI_Nazwisko) + ' ' + trim(PRI_Imie1) = '" & row("pracownik").ToString.Trim.Replace("'", "''") & "'")
                      ElseIf RB_PESEL.Checked = True Then
-                        Pracownicy_Optima_Rows = Pracownicy_Optima.Select("rtrim(PRI_Pesel) = '" & row("pracownik").ToString.Trim & "'")
+                        Pracownicy_Optima_Rows = Pracownicy_Optima.Select("trim(PRI_Pesel) = '" & row("pracownik").ToString.Trim.Replace("'", "''") & "'")
                      ElseIf RB_Imie.Checked = True Then
-                        Pracownicy_Optima_Rows = Pracownicy_Optima.Select("trim(PRI_Imie1) + ' ' + trim(PRI_Nazwisko) = '" & row("pracownik").ToString.Trim & "'")
+                        Pracownicy_Optima_Rows = Pracownicy_Optima.Select("trim(PRI_Imie1) + ' ' + trim(PRI_Nazwisko) = '" & row("pracownik").ToString.Trim.Replace("'", "''") & "'")
                      Else
-                        Pracownicy_Optima_Rows = Pracownicy_Optima.Select("trim(PRi_Kod) = '" & row("pracownik").ToString.Trim & "' ")
+                        Pracownicy_Optima_Rows = Pracownicy_Optima.Select("trim(PRi_Kod) = '" & row("pracownik").ToString.Trim.Replace("'", "''") & "' ")
                      End If
 
                      If Pracownicy_Optima_Rows.Length > 0 Then
@@ -472,13 +473,13 @@ Partial Public Class Form1
                               'jesli ma grupowac to tu jeszcze sprawdzenie kraju i ewentualnie grupowanie po
                               If _Grupowanie_Kraj = True Then
                                  'sprawdz, czy pracownik ma juz diete typu Kraj na zadany okres
-                                 Dim _PracDieta As DataTable = JK_Bibliotekax_4.Module_JK_Tabele.Tabela_Select("pdi_pdiid", "CDN.PracDiety", "PDI_PraId = " & Prac.ID & " and PDI_Kraj = '" & Kraje_Slownik(row("Kraj")) & "'  and " & " year(PDI_OkresOd) = " & Year(_DataOd) & " and month(PDI_OkresOd) = " & Month(_DataOd) & " ", "", False, 0)
+                                 Dim _PracDieta As DataTable = JK_Bibliotekax_4.Module_JK_Tabele.Tabela_Select("pdi_pdiid", "CDN.PracDiety", "PDI_PraId = " & Prac.ID & " and PDI_Kraj = '" & Kraje_Slownik(row("Kraj").ToString.Trim.ToUpper) & "'  and " & " year(PDI_OkresOd) = " & Year(_DataOd) & " and month(PDI_OkresOd) = " & Month(_DataOd) & " ", "", False, 0)
                                  If _PracDieta.Rows.Count > 0 Then
                                     _Dieta = Prac.PracDiety(" pdi_pdiid= " & _PracDieta.Rows(0)("pdi_pdiid"))
                                  Else
 
                                     _Dieta = Prac.PracDiety.AddNew
-                                    _Dieta.Kraj = Kraje_Slownik(row("Kraj"))
+                                    _Dieta.Kraj = Kraje_Slownik(row("Kraj").ToString.Trim.ToUpper)
 
                                     If _Grupowanie_JakoSuma = True Then
                                        _Dieta.OkresOd = Format(_DataOd, "yyyy-MM-" & Format(Prac.PracDiety.Count + 1, "00"))
@@ -491,7 +492,7 @@ Partial Public Class Form1
                               Else
                                  _Dieta = Prac.PracDiety.AddNew
 
-                                 _Dieta.Kraj = Kraje_Slownik(row("Kraj"))
+                                 _Dieta.Kraj = Kraje_Slownik(row("Kraj").ToString.Trim.ToUpper)
                                  _Dieta.OkresDo = Format(IIf(_DataOd > _DataDo, CDate(Format(_DataOd, "yyyy-MM-01")).AddMonths(1).AddDays(-1), _DataDo), "yyyy-MM-dd")
                                  _Dieta.OkresOd = _DataOd
                               End If
@@ -505,6 +506,7 @@ Partial Public Class Form1
                            JK_Module_Optima.JK_OPT_Sesja = JK_Module_Optima.JK_OPT_Login.CreateSession
 
                         Catch ex As Exception
+                           JK_Module_Optima.JK_OPT_Sesja = JK_Module_Optima.JK_OPT_Login.CreateSession
                            JK_Bibliotekax_4.Module_LOG.LOG_Zapisz_do_LOGu("Błąd! => (Zapis_Danych - RB_Diety) szukany PRA_Kod = '" & row("pracownik").ToString.Trim & "' " & ex.Message, "", "Ścieżka do plików LOG")
                            JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis("#CBłąd importu diety: " & ex.Message, False, "", False, False)
                         End Try
@@ -601,9 +603,11 @@ Partial Public Class Form1
                                     If IsDBNull(R("wartość 1")) = False Then DodHis.Wartosc1 = CDbl(R("wartość 1").ToString.Replace(".", ","))
                                     If IsDBNull(R("wartość 2")) = False Then DodHis.Wartosc2 = CDbl(R("wartość 2").ToString.Replace(".", ","))
 
-                                    Dim _DefDokId As CDNHeal.DefinicjaDokumentu = JK_Bibliotekax_4.JK_Module_Optima.JK_OPT_Sesja.CreateObject("CDN.DefinicjeDokumentow").Item("DDf_Nieaktywna = 0 and (DDf_Klasa = 600 or DDf_Klasa = 400) and " & " DDf_Symbol = '" & ComboBox_Lista.Text.Replace("'", "''") & "' ")
+                                    If ComboBox_Lista.Text.Trim <> "" Then
+                                       Dim _DefDokId As CDNHeal.DefinicjaDokumentu = JK_Bibliotekax_4.JK_Module_Optima.JK_OPT_Sesja.CreateObject("CDN.DefinicjeDokumentow").Item("DDf_Nieaktywna = 0 and (DDf_Klasa = 600 or DDf_Klasa = 400) and " & " DDf_Symbol = '" & ComboBox_Lista.Text.Replace("'", "''") & "' ")
 
-                                    DodHis.ListaPlacSymbol = _DefDokId
+                                       DodHis.ListaPlacSymbol = _DefDokId
+                                    End If
 
                                  End Try
                                  JK_Bibliotekax_4.Module_JK_Funkcje.oo()

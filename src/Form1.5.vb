@@ -67,9 +67,10 @@ Partial Public Class Form1
           Catch ex As Exception
             ' Fallback when the month cell does not parse: the first three characters are dropped,
             ' and the rest is read as "MM.yyyy". For example, "dd.03.yyyy" becomes "03.yyyy",
-            ' which gives 31 days.
+            ' which gives 31 days and records dated in March.
             pDataSymbol = Mid(LineIn.Split(";")(1).Trim, 4)
             pDzienWMiesiacu = DateTime.DaysInMonth(CInt(pDataSymbol.Split(".")(1)), CInt(pDataSymbol.Split(".")(0)))
+            DataPliku = DateSerial(CInt(pDataSymbol.Split(".")(1)), CInt(pDataSymbol.Split(".")(0)), 1)
           End Try
         ElseIf pElementPliku = "Typ dnia".ToUpper Then
           ' Everything after the first cell is kept, so index 0 is day 1. This matches the i_Dzien
@@ -153,9 +154,11 @@ Partial Public Class Form1
           Exit While
         End Try
       Catch ex As Exception
-        oo()
+        ' A line that can't be read into records is skipped: reading goes on with the next one.
+        LineIn = streamReader.ReadLine
       End Try
     End While
+    streamReader.Close()
   End Sub
 
   Sub import_4Trans_czasPracy()
@@ -176,6 +179,7 @@ Partial Public Class Form1
 
     Dim strXML As String
     strXML = streamReader.ReadToEnd
+    streamReader.Close()
 
     ' Escaped ampersands are turned into spaces before parsing, so an "&" in a name reaches the
     ' record as a blank.
@@ -233,7 +237,7 @@ Partial Public Class Form1
                                   For Each subxmlTyp_Dnia As Xml.XmlElement In subxmlKalDzien
                                     Select Case subxmlTyp_Dnia.Name.ToUpper
                                       Case "symbol".ToUpper
-                                        Select Case subxmlTyp_Dnia.InnerText.Trim
+                                        Select Case subxmlTyp_Dnia.InnerText.Trim.ToUpper
                                           Case "P".ToUpper
                                             Typ_Dnia = DniPracy_Class.DzienPracy._Typ_DniaPracy.Praca
                                             odbiorNadgodzin = ""

@@ -16,6 +16,7 @@ Partial Public Class Form1
         Dim MySr3 As System.IO.StreamReader = New System.IO.StreamReader(OpenFileDialog1.FileName, Encoding2)
 
         Dim strXML As String = MySr3.ReadToEnd()
+        MySr3.Close()
 
 
         ' Every escaped ampersand becomes a single space before parsing, so "A&amp;B" loads as "A

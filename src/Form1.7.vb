@@ -41,6 +41,7 @@ Partial Public Class Form1
         Dim Rejestr_Akronim As String = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Identyfikator pracownika używany jako akronim pracownika w Optimie", False).ToString.Trim.ToUpper
         Dim sr As New IO.StreamReader(OpenFileDialog1.FileName, kodowanie)
         Dim XMLnotEnc As String = sr.ReadToEnd
+        sr.Close()
         ' Every escaped ampersand becomes a space before parsing, so a name holding '&' reaches
         ' the records with a space in its place.
         XMLnotEnc = XMLnotEnc.Replace("&amp;", " ")
@@ -234,11 +235,9 @@ Partial Public Class Form1
                                                                                 If xEl5_2.Name.ToUpper = "TDlSanitariatRozliczenie".ToUpper Then
                                                                                     For Each xEl5_3 As XmlElement In xEl5_2
                                                                                         If xEl5_3.Name.ToUpper = "DlListaSanitariatRozliczenieWartosc".ToUpper Then
-                                                                                            ' One record is started per value list. It is not
-                                                                                            ' cleared between the
-                                                                                            ' TDlSanitariatRozliczenieWartosc entries inside it,
-                                                                                            ' so a later entry keeps the earlier entry's country
-                                                                                            ' name unless it carries its own.
+                                                                                            ' The driver's fields are set once per value list.
+                                                                                            ' Each TDlSanitariatRozliczenieWartosc entry inside it
+                                                                                            ' gets its own country name and amount.
                                                                                             DodatekPlacowy = Nothing
                                                                                             DodatekPlacowy.PracID = CInt(PracID)
 
@@ -257,13 +256,12 @@ Partial Public Class Form1
 
                                                                                             For Each xEl6_1 As XmlElement In xEl5_3
                                                                                                 If xEl6_1.Name.ToUpper = "TDlSanitariatRozliczenieWartosc".ToUpper Then
+                                                                                                    DodatekPlacowy.Dodatek_Nazwa = Nothing
+                                                                                                    DodatekPlacowy.Wartosc_1 = Nothing
                                                                                                     For Each xEl6_2 As XmlElement In xEl6_1
                                                                                                         If xEl6_2.Name.ToUpper = "SysPanstwo".ToUpper Then
                                                                                                             For Each xEl6_3 As XmlElement In xEl6_2
                                                                                                                 If xEl6_3.Name.ToUpper = "sam".ToUpper Then
-                                                                                                                    ' This sets the name only if SysPanstwo comes before
-                                                                                                                    ' wyl_kwota_PLN. The record is added the moment the
-                                                                                                                    ' amount is read.
                                                                                                                     DodatekPlacowy.Dodatek_Nazwa = "RozliczenieSanitariatów - państwo: " + xEl6_3.InnerText.Trim
                                                                                                                 End If
 
@@ -271,15 +269,14 @@ Partial Public Class Form1
                                                                                                         ElseIf xEl6_2.Name.ToUpper = "wyl_kwota_PLN".ToUpper Then
                                                                                                             ' Stored as read, dot included, with no rounding.
                                                                                                             DodatekPlacowy.Wartosc_1 = xEl6_2.InnerText.Trim
-                                                                                                            ' Each wyl_kwota_PLN adds its own record, so one
-                                                                                                            ' entry with two amounts yields two records. The
-                                                                                                            ' same And/Or rule as above decides whether a zero
-                                                                                                            ' is kept.
-                                                                                                            If (Rejestr_Import_ZeroweSkP And DodatekPlacowy.Wartosc_1.Replace(".", ",") = 0 Or Not DodatekPlacowy.Wartosc_1.Replace(".", ",") = 0) Then pDodatkiPlacowe.DodatkiPlacowe_AddNew(DodatekPlacowy)
-
                                                                                                         End If
 
                                                                                                     Next
+                                                                                                    ' Added after all children of the entry are read, so
+                                                                                                    ' element order inside it does not matter. An entry
+                                                                                                    ' without an amount adds nothing. The same And/Or rule
+                                                                                                    ' as above decides whether a zero is kept.
+                                                                                                    If DodatekPlacowy.Wartosc_1 IsNot Nothing AndAlso (Rejestr_Import_ZeroweSkP And DodatekPlacowy.Wartosc_1.Replace(".", ",") = 0 Or Not DodatekPlacowy.Wartosc_1.Replace(".", ",") = 0) Then pDodatkiPlacowe.DodatkiPlacowe_AddNew(DodatekPlacowy)
                                                                                                 End If
                                                                                             Next
                                                                                         End If

@@ -12,6 +12,8 @@ Partial Public Class Form1
         pDodatkiPlacowe = Nothing
         Dim objRead As New IO.StreamReader(OpenFileDialog1.FileName, Enc)
         plik_CSV = objRead.ReadLine()
+        ' An empty file has no header: nothing to read.
+        If IsNothing(plik_CSV) Then objRead.Close() : Exit Sub
         pDodatkiPlacowe_w = Nothing
         Dim PracNazwisko As String = "", KumulacjaPrac As Double = 0
         Dim WyplacajDataOd As Date, WyplacajDataDo As Date
@@ -160,6 +162,7 @@ Partial Public Class Form1
                 End If
             End While
         End If
+        objRead.Close()
     End Sub
 
 End Class

@@ -67,12 +67,14 @@ Partial Public Class Form1
 
             ' All rows are loaded before the connection is closed, and only then are they
             ' analysed.
-            _OleDbDataAdapter_XLS.Fill(_DataTable_XLS)
-
-            _OleDbDataAdapter_XLS.Dispose()
-            _OleDbCommand_XLS.Dispose()
-            _OleDbConnection_XLS.Close()
-            _OleDbConnection_XLS.Dispose()
+            Try
+                _OleDbDataAdapter_XLS.Fill(_DataTable_XLS)
+            Finally
+                _OleDbDataAdapter_XLS.Dispose()
+                _OleDbCommand_XLS.Dispose()
+                _OleDbConnection_XLS.Close()
+                _OleDbConnection_XLS.Dispose()
+            End Try
 
 
             Try
@@ -94,11 +96,13 @@ Partial Public Class Form1
                     _frm.TextBox.Text = Format(Year(Now), "0000") & "-" & Format(Month(Now), "00")
                     If (_frm.ShowDialog(Me) = DialogResult.OK) Then
                         ' The month is typed as rrrr-mm and becomes the first day of that month. A
-                        ' cancelled dialog leaves both dates at the current date and time.
+                        ' cancelled dialog stops the import with nothing read.
                         _Data_Wyplaty_OD = _frm.TextBox.Text.Split("-")(0) & "-" & _frm.TextBox.Text.Split("-")(1) & "-01"
                         ' Adding one month and subtracting one day gives the last day, so a 30-day
                         ' month yields 30.
                         _Data_Wyplaty_DO = (_frm.TextBox.Text.Split("-")(0) & "-" & _frm.TextBox.Text.Split("-")(1) & "-" & Format(_Data_Wyplaty_OD.AddMonths(+1).AddDays(-1).Day, "00"))
+                    Else
+                        Exit Sub
                     End If
                 End If
 
@@ -129,6 +133,8 @@ Partial Public Class Form1
                             Case _DataColumn.ColumnName.ToUpper = "Waluta".ToUpper
                             Case _DataColumn.ColumnName.ToUpper = "Kurs".ToUpper
                             Case _DataColumn.ColumnName.ToUpper = "Data kursu".ToUpper
+                            Case IsDBNull(_DataRow_XLS(_DataColumn.ColumnName))
+                                ' An empty cell holds no value, so it adds no attribute.
                             Case Else
                                 _lAtrybutPlacowy = New JK_Bibliotekax_4.JK_Struktury.AtrybutyPlacowe_Class.AtrybutPlacowy
                                 ' The whole driver name goes into the surname field and the first
@@ -191,6 +197,8 @@ Partial Public Class Form1
         ' The first line is the header. Its first two fields are the name and the month, and the
         ' rest are attribute names.
         Dim _Linia_Tekstu As String = _StreamReader_In_Txt.ReadLine
+        ' An empty file has no header: nothing to read.
+        If IsNothing(_Linia_Tekstu) Then _StreamReader_In_Txt.Close() : Exit Sub
 
         Dim _lAtrybutPlacowy As JK_Bibliotekax_4.JK_Struktury.AtrybutyPlacowe_Class.AtrybutPlacowy = New JK_Bibliotekax_4.JK_Struktury.AtrybutyPlacowe_Class.AtrybutPlacowy
         Dim _Prac_Nazwisko_Imie As String = ""

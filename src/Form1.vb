@@ -179,15 +179,14 @@ Partial Public Class Form1
         If OpenFileDialog1.ShowDialog = Windows.Forms.DialogResult.OK Then
             TextBox1.Text = OpenFileDialog1.FileName
             Importuj_Dane()
+            Button_Zapisz.Enabled = True
+            Button_Mapowania.Enabled = Button_Zapisz.Enabled
         End If
         ' Hiding the grid while every row is resized to its full content avoids repainting it row
         ' by row.
         DGV_Dane.Visible = False
         DGV_Dane.AutoResizeRows(DataGridViewAutoSizeRowsMode.AllCells)
         DGV_Dane.Visible = True
-
-        Button_Zapisz.Enabled = True
-        Button_Mapowania.Enabled = Button_Zapisz.Enabled
     End Sub
 
     Private Sub RadioButton_Czas_CheckedChanged(sender As Object, e As EventArgs) Handles RadioButton_Czas.CheckedChanged

@@ -8,16 +8,17 @@ Public Class Czytanie_Tests
         Nowy_Test()
         Dim P = Plik_4T(Kierowca_4T("1", "Jan", "Kowalski", "K001",
                                     Dzien_4T("2026-03-02", "P", "06:00", "16:00", "cp_jazda", "120", "cp_inna_praca", "90"),
-                                    Dzien_4T("2026-03-07", "W", "08:00", "09:00", "cp_jazda", "60")))
+                                    Dzien_4T("2026-03-07", "W", "08:00", "09:00", "cp_jazda", "60"),
+                                    Dzien_4T("2026-03-08", "w", "08:00", "09:00", "cp_jazda", "60")))
         Run(Sub()
                 Dim F = Otworz_Form1()
                 Wczytaj(F, P)
-                Assert.Equal({"Kowalski Jan", "Kowalski Jan", "Kowalski Jan"}, Kolumna(F, "pracownik"))
-                Assert.Equal({"2026-03-02", "2026-03-02", "2026-03-07"}, Kolumna(F, "data"))
-                Assert.Equal({"06:00:00", "08:00:00", "08:00:00"}, Kolumna(F, "od"))
-                Assert.Equal({"08:00:00", "09:30:00", "09:00:00"}, Kolumna(F, "do"))
-                Assert.Equal({"CP_JAZDA", "CP_INNA_PRACA", "CP_JAZDA"}, Kolumna(F, "strefa"))
-                Assert.Equal({"P", "P", "W"}, Kolumna(F, "typ dnia"))
+                Assert.Equal({"Kowalski Jan", "Kowalski Jan", "Kowalski Jan", "Kowalski Jan"}, Kolumna(F, "pracownik"))
+                Assert.Equal({"2026-03-02", "2026-03-02", "2026-03-07", "2026-03-08"}, Kolumna(F, "data"))
+                Assert.Equal({"06:00:00", "08:00:00", "08:00:00", "08:00:00"}, Kolumna(F, "od"))
+                Assert.Equal({"08:00:00", "09:30:00", "09:00:00", "09:00:00"}, Kolumna(F, "do"))
+                Assert.Equal({"CP_JAZDA", "CP_INNA_PRACA", "CP_JAZDA", "CP_JAZDA"}, Kolumna(F, "strefa"))
+                Assert.Equal({"P", "P", "W", "W"}, Kolumna(F, "typ dnia"))
                 F.Close()
             End Sub)
     End Sub
@@ -56,6 +57,10 @@ Public Class Czytanie_Tests
                 Assert.Equal({"14:15:00", "16:30:00"}, Kolumna(F, "do"))
                 Assert.Equal({"Jazda", "Jazda"}, Kolumna(F, "strefa"))
                 Assert.Equal({"P", "S"}, Kolumna(F, "typ dnia"))
+                ' A month the date parser doesn't take ("MM.yyyy" after three characters) and a zone row shorter than the month.
+                Wczytaj(F, Plik_ST("Kierowca;Nowak Anna", "Miesiąc;mc 04.2026", "Typ dnia;P;P;P", "Rozpoczęcie dnia;06:00;06:00;06:00", "Jazda;8:00:00;-"))
+                Assert.Equal({"2026-04-01"}, Kolumna(F, "data"))
+                Assert.Equal({"14:00:00"}, Kolumna(F, "do"))
                 F.Close()
             End Sub)
     End Sub
@@ -105,6 +110,15 @@ Public Class Czytanie_Tests
                 JK_Rejestry.Rejestr_Zapisz("Identyfikator pracownika używany jako akronim pracownika w Optimie", "nazwisko_imie", False)
                 Wczytaj(F, P)
                 Assert.Equal("Kowalski Jan", Kolumna(F, "pracownik")(0))
+                ' Sanitary settlements: each value entry has its own country, also when it comes after the amount.
+                Dim Placa = Placa_4T("2026-03-01", "2026-03-31", {})
+                Placa.<TRozPlaca>(0).Add(<DlListaSanitariatRozliczenie><TDlSanitariatRozliczenie><DlListaSanitariatRozliczenieWartosc>
+                                             <TDlSanitariatRozliczenieWartosc><SysPanstwo><sam>A</sam></SysPanstwo><wyl_kwota_PLN>10</wyl_kwota_PLN></TDlSanitariatRozliczenieWartosc>
+                                             <TDlSanitariatRozliczenieWartosc><wyl_kwota_PLN>20</wyl_kwota_PLN><SysPanstwo><sam>D</sam></SysPanstwo></TDlSanitariatRozliczenieWartosc>
+                                         </DlListaSanitariatRozliczenieWartosc></TDlSanitariatRozliczenie></DlListaSanitariatRozliczenie>)
+                Wczytaj(F, Plik_4T(Kierowca_4T("1", "Jan", "Kowalski", "K001", Placa)))
+                Assert.Equal({"RozliczenieSanitariatów - państwo: A", "RozliczenieSanitariatów - państwo: D"}, Kolumna(F, "nazwa"))
+                Assert.Equal({"10", "20"}, Kolumna(F, "wartość 1"))
                 F.Close()
             End Sub)
     End Sub
@@ -184,6 +198,10 @@ Public Class Czytanie_Tests
                 Assert.Equal({"NIEMCY", "AUSTRIA", "IKSLAND", "IKSLAND"}, Kolumna(F, "kraj"))
                 Assert.Equal({"200", "50,25", "10", "5"}, Kolumna(F, "wartość"))
                 Assert.EndsWith("#SLO;Słowenia#XX;Iksland", JK_Rejestry.Rejestr_Odczytaj("Lista krajów do importu Atrybutów (np. CH;Szwajcaria#A;Austria#B;Belgia# ...)", False))
+                ' A list ending with its separator, as in the setting's own example.
+                JK_Rejestry.Rejestr_Zapisz("Lista krajów do importu Atrybutów (np. CH;Szwajcaria#A;Austria#B;Belgia# ...)", "D;Niemcy#A;Austria#", False)
+                Wczytaj(F, Plik_4T(Kierowca_4T("1", "Jan", "Kowalski", "K001", Placa_4T("2026-03-01", "2026-03-31", {}, {"D", "200.00", "A", "50.25"}))))
+                Assert.Equal({"NIEMCY", "AUSTRIA"}, Kolumna(F, "kraj"))
                 F.Close()
             End Sub)
     End Sub

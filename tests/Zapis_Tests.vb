@@ -65,9 +65,13 @@ Public Class Zapis_Tests
                 Dim F = Otworz_Form1()
                 F.RadioButton_Dodatki.Checked = True
                 Importuj(F, Plik_4T(Kierowca_4T("1", "Jan", "Kowalski", "K001", Placa_4T("2026-03-01", "2026-03-31", {"Stawka miesięczna", "100.50"}))))
+                Assert.Equal({"1|Stawka miesięczna|1|Z|2026-03-01 00:00|2026-03-31 00:00|201"}, Wiersze(Dodatek))
+                ' A new period of the same component without a payroll list: a new history entry, not a second component.
+                F.ComboBox_Lista.SelectedItem = ""
+                Importuj(F, Plik_4T(Kierowca_4T("1", "Jan", "Kowalski", "K001", Placa_4T("2026-04-01", "2026-04-30", {"Stawka miesięczna", "80"}))))
                 F.Close()
             End Sub)
-        Assert.Equal({"1|Stawka miesięczna|1|Z|2026-03-01 00:00|2026-03-31 00:00|201"}, Wiersze(Dodatek))
+        Assert.Equal({"1|Stawka miesięczna|1|Z|2026-03-01 00:00|2026-03-31 00:00|201", "1|Stawka miesięczna|1||2026-04-01 00:00|2026-04-30 00:00|80"}, Wiersze(Dodatek & " ORDER BY DOH_WaznyOd"))
     End Sub
 
     Private Shared ReadOnly Atrybuty_ST As String() = {"Nazwisko;Okres;Wartość diet;7", "Kowalski Jan;03.2026;123,45;1", "Kowalski Jan;03.2026;10;0", "Obcy Adam;03.2026;5;0"}
@@ -123,6 +127,27 @@ Public Class Zapis_Tests
                 JK_Rejestry.Rejestr_Zapisz("Czy sumować diety do jednej pozycji dla pracownika <Tak/Nie>", "Nie", False)
                 F.Button_Zapisz.PerformClick()
                 Assert.Equal({"1|A|2026-03-01 00:00|2026-03-31 00:00|50,25", "1|D|2026-03-01 00:00|2026-03-31 00:00|200"}, Wiersze(Diety))
+                ' Identification by PESEL (SuperTacho's first column).
+                Baza("DELETE FROM CDN.PracDiety")
+                JK_Rejestry.Rejestr_Zapisz("Czy sumować diety do jednej pozycji dla pracownika <Tak/Nie>", "Tak", False)
+                F.RB_SuperTacho.Checked = True
+                F.RB_Diety.Checked = True
+                F.RB_PESEL.Checked = True
+                Importuj(F, Plik_ST("Pesel;Okres;Wartość diet", "80010112345;03.2026;123,45"))
+                Assert.Equal({"1||2026-03-01 00:00|2026-03-31 00:00|123,45"}, Wiersze(Diety))
+                ' A country unknown to Optima fails its own row only; the next row's save doesn't carry its half-made entry.
+                Baza("DELETE FROM CDN.PracDiety")
+                JK_Rejestry.Rejestr_Zapisz("Czy sumować diety do jednej pozycji dla pracownika <Tak/Nie>", "Nie", False)
+                JK_Rejestry.Rejestr_Zapisz("Czy sumować diety wg kraju dla pracownika <Tak/Nie>", "Nie", False)
+                F.RB_4Trans.Checked = True
+                F.RB_Diety.Checked = True
+                F.RB_Nazwisko.Checked = True
+                Odpowiedz_Na(Of JK_Form_Wprowadz)(Sub(o)
+                                                      o.TextBox.Text = "Iksland"
+                                                      o.DialogResult = DialogResult.OK
+                                                  End Sub)
+                Importuj(F, Plik_4T(Kierowca_4T("1", "Jan", "Kowalski", "K001", Placa_4T("2026-03-01", "2026-03-31", {}, {"XX", "10", "D", "200.00"}))))
+                Assert.Equal({"1|D|2026-03-01 00:00|2026-03-31 00:00|200"}, Wiersze(Diety))
                 F.Close()
             End Sub)
     End Sub
