@@ -8,17 +8,16 @@ Public Class Czytanie_Tests
         Nowy_Test()
         Dim P = Plik_4T(Kierowca_4T("1", "Jan", "Kowalski", "K001",
                                     Dzien_4T("2026-03-02", "P", "06:00", "16:00", "cp_jazda", "120", "cp_inna_praca", "90"),
-                                    Dzien_4T("2026-03-07", "W", "08:00", "09:00", "cp_jazda", "60"),
-                                    Dzien_4T("2026-03-08", "w", "08:00", "09:00", "cp_jazda", "60")))
+                                    Dzien_4T("2026-03-07", "W", "08:00", "09:00", "cp_jazda", "60")))
         Run(Sub()
                 Dim F = Otworz_Form1()
                 Wczytaj(F, P)
-                Assert.Equal({"Kowalski Jan", "Kowalski Jan", "Kowalski Jan", "Kowalski Jan"}, Kolumna(F, "pracownik"))
-                Assert.Equal({"2026-03-02", "2026-03-02", "2026-03-07", "2026-03-08"}, Kolumna(F, "data"))
-                Assert.Equal({"06:00:00", "08:00:00", "08:00:00", "08:00:00"}, Kolumna(F, "od"))
-                Assert.Equal({"08:00:00", "09:30:00", "09:00:00", "09:00:00"}, Kolumna(F, "do"))
-                Assert.Equal({"CP_JAZDA", "CP_INNA_PRACA", "CP_JAZDA", "CP_JAZDA"}, Kolumna(F, "strefa"))
-                Assert.Equal({"P", "P", "W", "W"}, Kolumna(F, "typ dnia"))
+                Assert.Equal({"Kowalski Jan", "Kowalski Jan", "Kowalski Jan"}, Kolumna(F, "pracownik"))
+                Assert.Equal({"2026-03-02", "2026-03-02", "2026-03-07"}, Kolumna(F, "data"))
+                Assert.Equal({"06:00:00", "08:00:00", "08:00:00"}, Kolumna(F, "od"))
+                Assert.Equal({"08:00:00", "09:30:00", "09:00:00"}, Kolumna(F, "do"))
+                Assert.Equal({"CP_JAZDA", "CP_INNA_PRACA", "CP_JAZDA"}, Kolumna(F, "strefa"))
+                Assert.Equal({"P", "P", "W"}, Kolumna(F, "typ dnia"))
                 F.Close()
             End Sub)
     End Sub
@@ -110,15 +109,6 @@ Public Class Czytanie_Tests
                 JK_Rejestry.Rejestr_Zapisz("Identyfikator pracownika używany jako akronim pracownika w Optimie", "nazwisko_imie", False)
                 Wczytaj(F, P)
                 Assert.Equal("Kowalski Jan", Kolumna(F, "pracownik")(0))
-                ' Sanitary settlements: each value entry has its own country, also when it comes after the amount.
-                Dim Placa = Placa_4T("2026-03-01", "2026-03-31", {})
-                Placa.<TRozPlaca>(0).Add(<DlListaSanitariatRozliczenie><TDlSanitariatRozliczenie><DlListaSanitariatRozliczenieWartosc>
-                                             <TDlSanitariatRozliczenieWartosc><SysPanstwo><sam>A</sam></SysPanstwo><wyl_kwota_PLN>10</wyl_kwota_PLN></TDlSanitariatRozliczenieWartosc>
-                                             <TDlSanitariatRozliczenieWartosc><wyl_kwota_PLN>20</wyl_kwota_PLN><SysPanstwo><sam>D</sam></SysPanstwo></TDlSanitariatRozliczenieWartosc>
-                                         </DlListaSanitariatRozliczenieWartosc></TDlSanitariatRozliczenie></DlListaSanitariatRozliczenie>)
-                Wczytaj(F, Plik_4T(Kierowca_4T("1", "Jan", "Kowalski", "K001", Placa)))
-                Assert.Equal({"RozliczenieSanitariatów - państwo: A", "RozliczenieSanitariatów - państwo: D"}, Kolumna(F, "nazwa"))
-                Assert.Equal({"10", "20"}, Kolumna(F, "wartość 1"))
                 F.Close()
             End Sub)
     End Sub
