@@ -1,6 +1,5 @@
 ''' <summary>
-''' Look of the message dialog (JK_Komunikat): background, icon and button icon. Callers also pass
-''' plain numbers: 1 = Blad background, 20 = error icon, 1 = OK button, 0 = no button.
+''' Look of the message dialog (JK_Komunikat): background, icon and button icon.
 ''' </summary>
 Public Module JK_Funkcje_Graficzne
 

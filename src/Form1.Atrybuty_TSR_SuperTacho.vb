@@ -184,15 +184,13 @@ Partial Public Class Form1
         'SuperTacho..
         'Kodowanie Windows-1250, CRLF, separator "Tab".
         'Id-kasta;Nazwisko;Imię;MM.RRRR ;ZaliczDniNiewyk_(Ubezp) ; => Tutaj alfanumeryczna nazwa (bez polskich znaków !) atrybutu ...
-        Dim _Enkodig_Tekstu_UTF8 As System.Text.Encoding = System.Text.Encoding.GetEncoding(65001)
-
-        ' The encoding is replaced before use, so the file is read as Windows-1250.
-        _Enkodig_Tekstu_UTF8 = System.Text.Encoding.GetEncoding("Windows-1250")
+        ' The file is read as Windows-1250.
+        Dim _Kodowanie_Tekstu As System.Text.Encoding = System.Text.Encoding.GetEncoding("Windows-1250")
 
         pAtrybutyPlacowe = New JK_Bibliotekax_4.JK_Struktury.AtrybutyPlacowe_Class
 
         ' Lines are split on semicolons.
-        Dim _StreamReader_In_Txt As StreamReader = New StreamReader(OpenFileDialog1.FileName, _Enkodig_Tekstu_UTF8)
+        Dim _StreamReader_In_Txt As StreamReader = New StreamReader(OpenFileDialog1.FileName, _Kodowanie_Tekstu)
 
         ' The first line is the header. Its first two fields are the name and the month, and the
         ' rest are attribute names.

@@ -19,7 +19,6 @@ Partial Public Class Form1
 
   Sub import_SuperTacho_czasPracy()
     Dim enc As System.Text.Encoding
-    enc = System.Text.Encoding.GetEncoding(65001)
     ' The file is read as Windows-1250, so the Polish row labels compared below, such as "Miesiąc"
     ' and "Rozpoczęcie dnia", have to decode correctly in that code page.
     enc = System.Text.Encoding.GetEncoding("Windows-1250")
@@ -164,7 +163,7 @@ Partial Public Class Form1
   Sub import_4Trans_czasPracy()
     Dim enc As System.Text.Encoding
     ' 4Trans files are read as UTF-8.
-    enc = System.Text.Encoding.GetEncoding(65001)
+    enc = System.Text.Encoding.UTF8
 
     pDniPracy = Nothing
 

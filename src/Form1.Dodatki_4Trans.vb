@@ -26,9 +26,8 @@ Partial Public Class Form1
         Dim Kwota As String = ""
 
 
-        ' Code page 65001 is UTF-8, so the export is read as UTF-8 whatever the file's own
-        ' declaration says.
-        Dim kodowanie As Encoding = Encoding.GetEncoding(65001)
+        ' The export is read as UTF-8 whatever the file's own declaration says.
+        Dim kodowanie As Encoding = Encoding.UTF8
 
         pDodatkiPlacowe = Nothing
         ' Only "TAK" in any case, with spaces around it, turns a setting on. Any other value

@@ -5,9 +5,8 @@ Partial Public Class Form1
         Dim d As Integer, plik_CSV As String
         Dim Enc As System.Text.Encoding
         Dim pDodatkiPlacowe_w As JK_Bibliotekax_4.JK_Struktury.DodatkiPlacowe_Class.DodatekPlacowy
-        Enc = System.Text.Encoding.GetEncoding(65001)   'Encoding.UTF8
-        ' The second assignment wins, so every layout is decoded as Windows-1250. The Polish
-        ' markers searched for below only match under the right encoding.
+        ' Every layout is decoded as Windows-1250. The Polish markers searched for below only
+        ' match under the right encoding.
         Enc = System.Text.Encoding.GetEncoding("Windows-1250")
         pDodatkiPlacowe = Nothing
         Dim objRead As New IO.StreamReader(OpenFileDialog1.FileName, Enc)

@@ -55,7 +55,7 @@ Partial Public Class Form1
 
             ' IMEX=1 makes mixed columns come back as text, so a cell may hold a Double or a
             ' String. The value conversion below handles both.
-            Dim strConOLE As String = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & OpenFileDialog1.FileName & ";Extended Properties=" & Chr(34) & "Excel 12.0;HDR=Yes;IMEX=1" & Chr(34) & ";"
+            Dim strConOLE As String = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & OpenFileDialog1.FileName & ";Extended Properties=" & ControlChars.Quote & "Excel 12.0;HDR=Yes;IMEX=1" & ControlChars.Quote & ";"
             'cHDR->  The first row of the file will be treated as a header row if it is set to Yes but will be treated as data if it is set to No..
             'cIMEX -> sets the Import Export Mode.
             '0 for Export, 1 for Import and 2 for Linked mode. By specifying the IMEX=1, I set the mode so that it treats the mixed data as TEXT. 

@@ -10,7 +10,7 @@ Partial Public Class Form1
     Public Sub import_4Trans_nieobecnosci()
 
 
-        Dim Encoding2 As System.Text.Encoding = System.Text.Encoding.GetEncoding(65001)
+        Dim Encoding2 As System.Text.Encoding = System.Text.Encoding.UTF8
 
 
         Dim MySr3 As System.IO.StreamReader = New System.IO.StreamReader(OpenFileDialog1.FileName, Encoding2)
@@ -151,14 +151,14 @@ Partial Public Class Form1
             Catch ex As Exception
                 ' Conversion errors in the data land here; drivers after the failing one are not
                 ' read, and pNieObecnosci keeps what was added before it.
-                JK_Bibliotekax_4.Module_Komunikat.JK_Komunikat(1, 20, "Błąd dekodowania danych pliku XML", ex.Message, "", 1, "", 0, True, -1, DialogResult.OK, -1, "", 0, Nothing)
+                JK_Bibliotekax_4.Module_Komunikat.JK_Komunikat(JK_Bibliotekax_4.JK_Funkcje_Graficzne._Tlo.Blad, JK_Bibliotekax_4.JK_Funkcje_Graficzne._Ikona.Blad, "Błąd dekodowania danych pliku XML", ex.Message, "", JK_Bibliotekax_4.JK_Funkcje_Graficzne._Button_Ikona.OK, "", JK_Bibliotekax_4.JK_Funkcje_Graficzne._Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", JK_Bibliotekax_4.JK_Funkcje_Graficzne._Button_Ikona.Brak, Nothing)
             End Try
 
 
         Catch ex As Exception
             ' Reached when LoadXml rejects the text as malformed XML, before any absence is
             ' collected.
-            JK_Bibliotekax_4.Module_Komunikat.JK_Komunikat(1, 20, "Błąd struktury XML", "Błąd struktury XML " & ex.Message, "", 1, "", 0, True, -1, DialogResult.OK, -1, "", 0, Nothing)
+            JK_Bibliotekax_4.Module_Komunikat.JK_Komunikat(JK_Bibliotekax_4.JK_Funkcje_Graficzne._Tlo.Blad, JK_Bibliotekax_4.JK_Funkcje_Graficzne._Ikona.Blad, "Błąd struktury XML", "Błąd struktury XML " & ex.Message, "", JK_Bibliotekax_4.JK_Funkcje_Graficzne._Button_Ikona.OK, "", JK_Bibliotekax_4.JK_Funkcje_Graficzne._Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", JK_Bibliotekax_4.JK_Funkcje_Graficzne._Button_Ikona.Brak, Nothing)
 
         End Try
 
