@@ -79,14 +79,8 @@ Partial Public Class Form1
 
             Try
                 'Wyszukujemy potrzebne dane w wierszach
-                Dim _Nazwisko As String = ""
-                Dim _Imie As String = ""
-                Dim _ImieNazwisko As String = ""
                 Dim _Data_Wyplaty_OD As DateTime = Now
                 Dim _Data_Wyplaty_DO As DateTime = Now
-                Dim _MM As String = ""
-                Dim _RRRR As String = ""
-                Dim _RRRR_MM As String = ""
                 Dim _Miesiac As DateTime
 
                 If (_Typ_Pliku_Do_Import <> "Plik R-ZW") Then '-------------------------------------------------------------- NOT R-ZW
@@ -154,10 +148,9 @@ Partial Public Class Form1
                                 End If
                                 _lAtrybutPlacowy.Atrybut_Nazwa = _DataColumn.ColumnName
                                 _lAtrybutPlacowy.Atrybut_Opis = _DataColumn.ColumnName
-                                ' False converts to 0 here. Non-zero values are always added,
-                                ' while zeros are added only when the registry flag is "TAK". And
-                                ' binds tighter than Or.
-                                If (_Importuj_Zerowe_Skladniki_Plac = True And _lAtrybutPlacowy.Wartosc = False) Or _lAtrybutPlacowy.Wartosc <> False Then
+                                ' Non-zero values are always added, while zeros are added only
+                                ' when the registry flag is "TAK". And binds tighter than Or.
+                                If (_Importuj_Zerowe_Skladniki_Plac = True And _lAtrybutPlacowy.Wartosc = 0) Or _lAtrybutPlacowy.Wartosc <> 0 Then
                                     pAtrybutyPlacowe.AtrybutyPlacowe_AddNew(_lAtrybutPlacowy)
                                 End If
                         End Select
@@ -245,7 +238,7 @@ Partial Public Class Form1
                         ' entries already added from it remain.
                         _Wartość_Atrybutu = CType(_lWartosci_Atrybutow(_Index_Atrybutu + 2).Trim, Double)
 
-                        If (_Importuj_Zerowe_Skladniki_Plac = True And _Wartość_Atrybutu = False) Or _Wartość_Atrybutu <> False Then
+                        If (_Importuj_Zerowe_Skladniki_Plac = True And _Wartość_Atrybutu = 0) Or _Wartość_Atrybutu <> 0 Then
                             _lAtrybutPlacowy = New JK_Bibliotekax_4.JK_Struktury.AtrybutyPlacowe_Class.AtrybutPlacowy
 
                             _lAtrybutPlacowy.Prac_Nazwisko = _Prac_Nazwisko_Imie

@@ -81,7 +81,6 @@ Partial Public Class Form1
           pGodziny = Mid(LineIn, InStr(LineIn, ";") + 1).Split(";")
 
           Dim pGodzinaOd As Date = Nothing
-          Dim pGodzinaDo As String = Nothing
 
           For i_Dzien As Integer = 0 To pDzienWMiesiacu - 1
             ' A "-" cell means the driver did not work in this zone that day, so no record is
@@ -110,13 +109,11 @@ Partial Public Class Form1
                   pGodzinaDo_Data = pGodzinaDo_Data.AddMinutes(Mid("0" & LineIn.Split(";")(i_Dzien + 1).Trim, 4, 2))
                   .GodzinaDo = Format(pGodzinaDo_Data.AddSeconds(Mid("0" & LineIn.Split(";")(i_Dzien + 1).Trim, 7, 2)), "HH:mm:ss")
                 Else
-                  Dim pGodzinaDo_Data As Date = Nothing
-                  pGodzinaDo_Data = pGodzinaOd
+                  Dim pGodzinaDo_Data As Date = pGodzinaOd
                   pGodzinaDo_Data = pGodzinaDo_Data.AddHours(Mid(LineIn.Split(";")(i_Dzien + 1).Trim, 1, 2))
                   pGodzinaDo_Data = pGodzinaDo_Data.AddMinutes(Mid(LineIn.Split(";")(i_Dzien + 1).Trim, 4, 2))
                   .GodzinaDo = Format(pGodzinaDo_Data.AddSeconds(Mid(LineIn.Split(";")(i_Dzien + 1).Trim, 7, 2)), "HH:mm:ss")
                 End If
-                pGodzinaDo = .GodzinaDo
 
                 .StrefaPracy = LineIn.Split(";")(0).Trim.ToUpper
 

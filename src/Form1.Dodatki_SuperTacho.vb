@@ -14,7 +14,7 @@ Partial Public Class Form1
         ' An empty file has no header: nothing to read.
         If IsNothing(plik_CSV) Then objRead.Close() : Exit Sub
         pDodatkiPlacowe_w = Nothing
-        Dim PracNazwisko As String = "", KumulacjaPrac As Double = 0
+        Dim PracNazwisko As String = ""
         Dim WyplacajDataOd As Date, WyplacajDataDo As Date
         ' This counts the value columns after the name and period columns. A header
         ' "Nazwisko;Okres;A;B;C" gives 5 - 2 = 3.

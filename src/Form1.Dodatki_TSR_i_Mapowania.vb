@@ -93,19 +93,10 @@ Partial Public Class Form1
 #Region "Przegrucowanie pliku XLS"
 
             Try
-                Dim pNumer_Licencji_nowe_pole As String = ""
-                Dim pNazwisko_nowe_pole As String = ""
-                Dim pImie_nowe_pole As String = ""
                 ' These are set from the month dialog. Cancelling it stops the import with nothing
                 ' read.
                 Dim pDataOd_nowe_pole As DateTime = Now
                 Dim pDataDo_nowe_pole As DateTime = Now
-
-                Dim pNormalny_miesiac As String = ""
-                Dim pNormalny_rok As String = ""
-                Dim pNormalny_dzien As String = ""
-                Dim pOkresX As String = ""
-                Dim pOkresY As String = ""
 
                 Dim pClickedXLS As DataRow
                 Dim pColumn As DataColumn
@@ -164,7 +155,7 @@ Partial Public Class Form1
                             pDodatek.Prac_Imie = ""
                             pDodatek.Wyplacaj_DataOd = pDataOd_nowe_pole
                             pDodatek.Wyplacaj_DataDo = pDataDo_nowe_pole
-                            pDodatek.Wyplacaj_Na_Liscie = pNormalny_dzien
+                            pDodatek.Wyplacaj_Na_Liscie = ""
 
                             If TypeOf pClickedXLS.Item(pColumn.ColumnName) Is Double Then
                                 ' IIf evaluates both branches, so the value is read and converted

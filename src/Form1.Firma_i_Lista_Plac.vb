@@ -16,7 +16,7 @@ Partial Public Class Form1
     Private Sub TSCB_Wielofirmowosc_SelectedIndexChanged(sender As Object, e As EventArgs)
         ' The catalog is the selected company database; it uses Windows authentication or the
         ' stored SQL login.
-        Dim Server_Connect As String = "Data Source=" & JK_Bibliotekax_4.Module_JK_Tabele._Serwer & ";Initial Catalog=" + CType(TSCB_Wielofirmowosc.SelectedItem, Object).value + ";" + IIf(JK_Bibliotekax_4.Module_JK_Tabele._Serwer_Integrated_Security, "Integrated Security=True", "user id=" & JK_Bibliotekax_4.Module_JK_Tabele._Serwer_User & ";password=" & JK_Bibliotekax_4.Module_JK_Tabele._Serwer_Haslo).ToString
+        Dim Server_Connect As String = "Data Source=" & JK_Bibliotekax_4.Module_JK_Tabele._Serwer & ";Initial Catalog=" + TSCB_Wielofirmowosc.SelectedItem.value + ";" + IIf(JK_Bibliotekax_4.Module_JK_Tabele._Serwer_Integrated_Security, "Integrated Security=True", "user id=" & JK_Bibliotekax_4.Module_JK_Tabele._Serwer_User & ";password=" & JK_Bibliotekax_4.Module_JK_Tabele._Serwer_Haslo).ToString
         Try
             ' Closing may fail, for example when no connection exists yet; any error is ignored so
             ' switching to the new company can still go ahead.

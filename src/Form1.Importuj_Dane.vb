@@ -23,14 +23,9 @@ Partial Public Class Form1
         DGV_Dane.Columns.Clear()
         DGV_Dane.DataSource = Nothing
         dt = New DataTable
-        dt.Rows.Clear()
-        dt.Columns.Clear()
         dt.Columns.Add("Lp", Type.GetType("System.String"))
         dt.Columns.Add("pracownik", Type.GetType("System.String"))
         Dim Nr_Pozycji As Integer = 0
-        ' Stays -1 when no branch sets it, for example for the import types that only show
-        ' "not done yet".
-        Dim Zakladka As Integer = -1
         Try
             If RadioButton_Czas.Checked Then
 
@@ -99,7 +94,7 @@ Partial Public Class Form1
                             ' With RB_Akronim the employee identifier is shown. Otherwise
                             ' "Surname Name" is shown, and the outer Trim drops the trailing
                             ' space when the first name is empty.
-                            dt.Rows(dt.Rows.Count - 1)("pracownik") = DzienPracy.Prac_Identyfikator.Trim.Trim
+                            dt.Rows(dt.Rows.Count - 1)("pracownik") = DzienPracy.Prac_Identyfikator.Trim
                         Else
                             dt.Rows(dt.Rows.Count - 1)("pracownik") = (DzienPracy.Prac_Nazwisko.Trim & " " & DzienPracy.Prac_Imie).Trim
                         End If
@@ -152,7 +147,6 @@ Partial Public Class Form1
                     End Try
 
                 Next
-                Zakladka = 5
 
             ElseIf RadioButton_Stawki.Checked Then
 
@@ -220,7 +214,7 @@ Partial Public Class Form1
                         dt.Rows(dt.Rows.Count - 1)("Lp") = Nr_Pozycji
 
                         If RB_Akronim.Checked Then
-                            dt.Rows(dt.Rows.Count - 1)("pracownik") = NieObecnosc.Prac_Identyfikator.Trim.Trim
+                            dt.Rows(dt.Rows.Count - 1)("pracownik") = NieObecnosc.Prac_Identyfikator.Trim
                         Else
                             dt.Rows(dt.Rows.Count - 1)("pracownik") = (NieObecnosc.Prac_Nazwisko.Trim & " " & NieObecnosc.Prac_Imie).Trim
                         End If
@@ -246,7 +240,6 @@ Partial Public Class Form1
                         Label_Ostatnio.Text = "nie udało się poprawnie zaimportować danych!"
                     End Try
                 Next
-                Zakladka = 4
 
             ElseIf RadioButton_Zestawienia.Checked Then
 
@@ -312,8 +305,6 @@ Partial Public Class Form1
 
                 Try
 
-                    Dim tblElementyAtrybutu As New DataTable
-
                     Nr_Pozycji = 0
 
                     For Each Atrybut In pAtrybutyPlacowe.AtrybutyPlacowe
@@ -324,7 +315,7 @@ Partial Public Class Form1
                         dt.Rows(dt.Rows.Count - 1)("Lp") = Nr_Pozycji
 
                         If RB_Akronim.Checked Then
-                            dt.Rows(dt.Rows.Count - 1)("pracownik") = Atrybut.Prac_Identyfikator.Trim.Trim
+                            dt.Rows(dt.Rows.Count - 1)("pracownik") = Atrybut.Prac_Identyfikator.Trim
                         Else
                             dt.Rows(dt.Rows.Count - 1)("pracownik") = (Atrybut.Prac_Nazwisko.Trim & " " & Atrybut.Prac_Imie).Trim
                         End If
@@ -335,7 +326,6 @@ Partial Public Class Form1
 
                         'w tym miejscu zamieniamy nazwę atrybutu na akronim/nazwę z CDN-a (wczytane do tabeli tblAtrybuty)
                         Dim Element_Atrybut As String = "błąd odszukania atrybutu płacowego"
-                        Dim Opis_Atrybutu As String = "błąd odszukania mapowania atrybutu płacowego"
 
                         ' The attribute name is the lookup key. The mapping table is checked
                         ' before the class dictionary.
@@ -365,8 +355,6 @@ Partial Public Class Form1
 
                     ' Saving and editing mappings are enabled only when the whole loop
                     ' finished without an exception.
-                    Zakladka = 6
-
                     Button_Zapisz.Enabled = True
                     Button_Mapowania.Enabled = Button_Zapisz.Enabled
 
@@ -413,8 +401,6 @@ Partial Public Class Form1
                         diety.Add(Kraj.Split(";")(0).Trim.ToUpper, Kraj.Split(";")(1).Trim.ToUpper)
                     Next
 
-                    Dim tblElementyAtrybutu As New DataTable
-
                     Nr_Pozycji = 0
 
                     For Each Atrybut In pAtrybutyPlacowe.AtrybutyPlacowe
@@ -429,7 +415,7 @@ Partial Public Class Form1
                             dt.Rows.Add()
                             dt.Rows(dt.Rows.Count - 1)("Lp") = Nr_Pozycji
                             If RB_Akronim.Checked Then
-                                dt.Rows(dt.Rows.Count - 1)("pracownik") = Atrybut.Prac_Identyfikator.Trim.Trim
+                                dt.Rows(dt.Rows.Count - 1)("pracownik") = Atrybut.Prac_Identyfikator.Trim
                             Else
                                 dt.Rows(dt.Rows.Count - 1)("pracownik") = (Atrybut.Prac_Nazwisko.Trim & " " & Atrybut.Prac_Imie).Trim
                             End If
@@ -493,9 +479,6 @@ Partial Public Class Form1
                         End If
 
                     Next
-
-                    ' Each branch sets its own value of Zakladka.
-                    Zakladka = 5
 
                     Button_Zapisz.Enabled = True
                     Button_Mapowania.Enabled = Button_Zapisz.Enabled
@@ -564,8 +547,6 @@ Partial Public Class Form1
 
                 Try
 
-                    Dim tblElementyDodatku As New DataTable
-
                     Nr_Pozycji = 0
 
                     For Each dp In pDodatkiPlacowe.DodatkiPlacowe
@@ -576,7 +557,7 @@ Partial Public Class Form1
                         dt.Rows(dt.Rows.Count - 1)("Lp") = Nr_Pozycji
 
                         If RB_Akronim.Checked Then
-                            dt.Rows(dt.Rows.Count - 1)("pracownik") = dp.Prac_Identyfikator.Trim.Trim
+                            dt.Rows(dt.Rows.Count - 1)("pracownik") = dp.Prac_Identyfikator.Trim
                         Else
                             dt.Rows(dt.Rows.Count - 1)("pracownik") = (dp.Prac_Nazwisko.Trim & " " & dp.Prac_Imie).Trim
                         End If
@@ -589,7 +570,6 @@ Partial Public Class Form1
 
                         'w tym miejscu zamieniamy nazwę dodatku na akronim/nazwę z CDN-a (wczytane do tabeli tblDodatki)
                         Dim Element_Dodatku As String = "błąd odszukania składnika płacowego"
-                        Dim Opis_Dodatku As String = "błąd odszukania mapowania składnika płacowego"
 
                         ' Supplements are matched by their acronym from the file. The name
                         ' from the file is only shown in the "nazwa" column.
@@ -617,8 +597,6 @@ Partial Public Class Form1
                         dt.Rows(dt.Rows.Count - 1)("dodatek") = Element_Dodatku
 
                     Next
-
-                    Zakladka = 4
 
                     ' Same rule as for attributes: the buttons are enabled only when no
                     ' exception occurred in the loop.

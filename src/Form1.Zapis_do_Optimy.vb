@@ -21,9 +21,7 @@ Partial Public Class Form1
       Dim _Licznik As Integer = 0
       If Not JK_Bibliotekax_4.Module_JK_Licencja._Czy_Wersja_Demo Then
 
-         _Licznik = 0
-
-         If (TryCast(dt.Columns("status"), DataColumn) Is Nothing) Then
+         If dt.Columns("status") Is Nothing Then
             Dim dc As New System.Data.DataColumn("status")
             dt.Columns.Add(dc)
             DGV_Dane.DataSource = dt.DefaultView
@@ -230,11 +228,8 @@ Partial Public Class Form1
                            Dim Abs_TnbId As Integer = Tabela_Nieobecnosc.Rows(0)("TNB_TnbId")
                            Dim Abs_DataOd As String = Format(CDate(row("od")), "yyyy-MM-dd") & " 00:00:00"
                            Dim Abs_DataDo As String = Format(CDate(row("do")), "yyyy-MM-dd") & " 00:00:00"
-                           Dim Abs_Uwagi As String = Tabela_Nieobecnosc.Rows(0)("TNB_Nazwa")
-                           Dim Abs_TnbID2 As Integer = Tabela_Nieobecnosc.Rows(0)("TNB_TnbId")
                            Dim Abs_DataOd2 As String = Format(CDate(row("od")), "yyyy-MM-dd") & " 00:00:00"
                            Dim Abs_DataDo2 As String = Format(CDate(row("do")), "yyyy-MM-dd") & " 00:00:00"
-                           Dim Abs_BoRodzaj As String = "''"
                            Dim Abs_Typ As Integer = 1
                            Dim Abs_Usp As Integer = 1
                            Dim Komenda As String = "exec CDN.PracModyfikujNieobecnosc   " & _
@@ -320,7 +315,7 @@ Partial Public Class Form1
                         _Licznik = 0
                      End If
 
-                     Dim Tabela As New System.Data.DataTable
+                     Dim Tabela As System.Data.DataTable
                      If RB_Nazwisko.Checked = True Then
                         Tabela = JK_Bibliotekax_4.Module_JK_Tabele.Tabela_Select("PRI_Kod as Pracownik", "CDN.Pracidx", "rtrim(PRI_Nazwisko) + ' ' + rtrim(PRI_Imie1) = '" & Atrybut.Prac_Nazwisko.Trim.Replace("'", "''") & "'", "", False, 0)
                      ElseIf RB_PESEL.Checked = True Then
@@ -342,9 +337,7 @@ Partial Public Class Form1
 
                            Dim _CDNKadry_ListaPracownikow As CDNPrac.Pracownicy = JK_Module_Optima.JK_OPT_Sesja.CreateObject("CDN.Pracownicy")
 
-                           Dim Prac As CDNPrac.Pracownik = New CDNPrac.Pracownik
-
-                           Prac = _CDNKadry_ListaPracownikow("PRA_Kod = '" & Tabela.Rows(0)("Pracownik").ToString.Trim & "'")
+                           Dim Prac As CDNPrac.Pracownik = _CDNKadry_ListaPracownikow("PRA_Kod = '" & Tabela.Rows(0)("Pracownik").ToString.Trim & "'")
 
 
                            Dim PracAtrybuty As New OP_KALB2Lib.AtrybutClass
@@ -429,14 +422,10 @@ Partial Public Class Form1
                      End If
 
                      If Pracownicy_Optima_Rows.Length > 0 Then
-                        Dim Ob_Atrb_Klas As New OP_KALB2Lib.KlasaAtrybutowClass
-
                         Try
                            Dim _CDNKadry_ListaPracownikow As CDNPrac.Pracownicy = JK_Bibliotekax_4.JK_Module_Optima.JK_OPT_Sesja.CreateObject("CDN.Pracownicy")
 
-                           Dim Prac As CDNPrac.Pracownik = New CDNPrac.Pracownik
-
-                           Prac = _CDNKadry_ListaPracownikow("PRA_Kod = '" & Pracownicy_Optima_Rows(0)("Pracownik").ToString.Trim & "'")
+                           Dim Prac As CDNPrac.Pracownik = _CDNKadry_ListaPracownikow("PRA_Kod = '" & Pracownicy_Optima_Rows(0)("Pracownik").ToString.Trim & "'")
 
                            Dim _Dieta As CDNPrac.PracDieta = New CDNPrac.PracDieta
                            Dim _DataOd As Date = JK_Bibliotekax_4.Module_JK_Funkcje.JK_Data_Parse(row("wyplacaj od"), "")
@@ -524,9 +513,6 @@ Partial Public Class Form1
                JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis("#ZKoniec importu.", False, "", False, False)
                TSL_Status.Text = "Koniec importu."
             Else
-               Dim _Pola_Dodatki As String = "DOD_PraId" & vbTab & ",DOD_Nazwa" & vbTab & ",DOD_RdzId" & vbTab & ",DOD_Rodzaj" & vbTab
-               Dim _Pola_DodatkiHistorie As String = "DOH_DodId, DOH_TwpId, DOH_ListaPlacSymbol, DOH_Nazwa, DOH_OkresOd, DOH_OkresDo, DOH_WaznyOd, DOH_WaznyDo, DOH_Wartosc1, DOH_Wartosc2, DOH_PozyczkaNr, DOH_Opis, DOH_OpeZalId, DOH_StaZalId, DOH_TS_Zal, DOH_OpeModId, DOH_StaModId, DOH_TS_Mod, DOH_OpeModKod, DOH_OpeModNazwisko, DOH_OpeZalKod, DOH_OpeZalNazwisko"
-
                _Importuj_Jako_Aktualizacja = False
 
                If JK_Module_Optima.JK_CDN_Logowanie_OPT("KB;PK", TSCB_Wielofirmowosc, New CDNBase.ApplicationClass, JK_Module_Optima.JK_OPT_Login, False, Nothing, False) = True Then
@@ -569,8 +555,7 @@ Partial Public Class Form1
                            Try
                               JK_Module_Optima.JK_OPT_Sesja = JK_Module_Optima.JK_OPT_Login.CreateSession
                               Dim _CDNKadry_ListaPracownikow As CDNPrac.Pracownicy = JK_Module_Optima.JK_OPT_Sesja.CreateObject("CDN.Pracownicy")
-                              Dim Prac As CDNPrac.Pracownik = New CDNPrac.Pracownik
-                              Prac = _CDNKadry_ListaPracownikow("PRA_PraID = " & Pracownicy_Optima_Rows(0)("Pracownik") & " ")
+                              Dim Prac As CDNPrac.Pracownik = _CDNKadry_ListaPracownikow("PRA_PraID = " & Pracownicy_Optima_Rows(0)("Pracownik") & " ")
                               Dim _Skl_Wyn_Pracownik As CDNPrac.DodatekClass
                               Dim _Skl_Wyn_SkladnikWynagrodzen As CDNPlcfg.TypSkladnika
 
@@ -673,7 +658,7 @@ nastepny_rekord_diety:
          End Try
          DGV_Dane.Visible = False
 
-         If TryCast(dt.Columns("status"), DataColumn) Is Nothing = False Then
+         If dt.Columns("status") IsNot Nothing Then
             dt.Columns("status").Dispose()
             DGV_Dane.DataSource = dt.DefaultView
          End If

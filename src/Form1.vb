@@ -107,7 +107,6 @@ Partial Public Class Form1
         ' The value is trimmed and compared case-insensitively, so only "Optimy" selects names
         ' from Optima and every other value, empty included, means names from the file.
         _Pobieraj_Nazwy_Dodatkow_OPT = (Rejestr_Odczytaj("Pobieraj nazwy dodatków z <Optimy/Pliku>", False).ToString.Trim.ToUpper = "Optimy".ToUpper)
-        _Pobieraj_Nazwy_Dodatkow_OPT = (Rejestr_Odczytaj("Pobieraj nazwy dodatków z <Optimy/Pliku>", False).ToString.Trim.ToUpper = "Optimy".ToUpper)
         JK_Mapowanie_Sprawdz_Tabele(False, True)
         JK_OPT_Wielofirmowosc_Ustaw_Last_Selected()
 
