@@ -208,7 +208,7 @@ Partial Public Class Form1
         ReDim _Nazwy_Atrybutow(_Ile_Atrybutow + 2)
         _Linia_Tekstu.Split(";").CopyTo(_Nazwy_Atrybutow, 0)
 
-        Dim _Importuj_Zerowe_Skladniki_Plac As Boolean = (JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Importuj zerowe atrybuty płacowe (ST) <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK")
+        Dim _Importuj_Zerowe_Atrybuty As Boolean = (JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Importuj zerowe atrybuty płacowe (ST) <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK")
 
         Dim _Wartość_Atrybutu As Double = 0
         ' The header has already been read, so reading resumes with data lines. The loop ends when
@@ -238,7 +238,7 @@ Partial Public Class Form1
                         ' entries already added from it remain.
                         _Wartość_Atrybutu = CType(_lWartosci_Atrybutow(_Index_Atrybutu + 2).Trim, Double)
 
-                        If (_Importuj_Zerowe_Skladniki_Plac = True And _Wartość_Atrybutu = 0) Or _Wartość_Atrybutu <> 0 Then
+                        If (_Importuj_Zerowe_Atrybuty = True And _Wartość_Atrybutu = 0) Or _Wartość_Atrybutu <> 0 Then
                             _lAtrybutPlacowy = New JK_Bibliotekax_4.JK_Struktury.AtrybutyPlacowe_Class.AtrybutPlacowy
 
                             _lAtrybutPlacowy.Prac_Nazwisko = _Prac_Nazwisko_Imie

@@ -32,25 +32,25 @@ Partial Public Class Form1
         pDodatkiPlacowe = Nothing
         ' Only "TAK" in any case, with spaces around it, turns a setting on. Any other value
         ' leaves it off.
-        Dim Rejestr_ZaokrT_Atrb_Dodatki_Format As Boolean = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Zaokrąglaj wartości (atrybutów i dodatków) do dwóch miejsc po przecinku <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK"
-        Dim Rejestr_Import_ZeroweSkP As Boolean = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj(Ustawienie_Zerowych, False).ToString.Trim.ToUpper = "TAK"
+        Dim Rejestr_Zaokraglaj As Boolean = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Zaokrąglaj wartości (atrybutów i dodatków) do dwóch miejsc po przecinku <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK"
+        Dim Rejestr_Importuj_Zerowe As Boolean = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj(Ustawienie_Zerowych, False).ToString.Trim.ToUpper = "TAK"
 
         ' Upper-cased because it is compared with upper-cased tag names below. "NAZWISKO_IMIE"
         ' means the identifier is the surname and first name instead of a code tag.
         Dim Rejestr_Akronim As String = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Identyfikator pracownika używany jako akronim pracownika w Optimie", False).ToString.Trim.ToUpper
         Dim sr As New IO.StreamReader(OpenFileDialog1.FileName, kodowanie)
-        Dim XMLnotEnc As String = sr.ReadToEnd
+        Dim strXML As String = sr.ReadToEnd
         sr.Close()
         ' Every escaped ampersand becomes a space before parsing, so a name holding '&' reaches
         ' the records with a space in its place.
-        XMLnotEnc = XMLnotEnc.Replace("&amp;", " ")
+        strXML = strXML.Replace("&amp;", " ")
         Dim DodatekPlacowy As JK_Bibliotekax_4.JK_Struktury.DodatkiPlacowe_Class.DodatekPlacowy
         Try
             DodatekPlacowy = Nothing
             Dim xmlDoc As New XmlDocument()
             ' A parse failure here is caught by the outer handler ("Błąd struktury XML"). Errors
             ' while walking the tree go to the inner one.
-            xmlDoc.LoadXml(XMLnotEnc)
+            xmlDoc.LoadXml(strXML)
 
             Try
                 ' Enumerating the document visits its top-level nodes, and only the root element
@@ -164,14 +164,14 @@ Partial Public Class Form1
                                                                                         ' rounding would give 0.12. IIf evaluates both
                                                                                         ' branches, so an unparsable amount throws even with
                                                                                         ' rounding off.
-                                                                                        DodatekPlacowy.Wartosc_1 = IIf(Rejestr_ZaokrT_Atrb_Dodatki_Format = True, Math.Round(CDbl(Kwota.Replace(".", ",")), 2, MidpointRounding.AwayFromZero), CDbl(Kwota.Replace(".", ",")))
+                                                                                        DodatekPlacowy.Wartosc_1 = IIf(Rejestr_Zaokraglaj = True, Math.Round(CDbl(Kwota.Replace(".", ",")), 2, MidpointRounding.AwayFromZero), CDbl(Kwota.Replace(".", ",")))
                                                                                         DodatekPlacowy.Dodatek_Akronim = Kod_DodatkuPlacowego
                                                                                         DodatekPlacowy.Dodatek_Nazwa = KP_Nazwa_Dodatku
                                                                                         ' And binds tighter than Or. So the record is added
                                                                                         ' when the amount is non-zero, or when it is zero
                                                                                         ' and zero import is on. With the setting off, 0 is
                                                                                         ' skipped and 0.01 is kept.
-                                                                                        If Rejestr_Import_ZeroweSkP And DodatekPlacowy.Wartosc_1 = 0 Or Not DodatekPlacowy.Wartosc_1 = 0 Then pDodatkiPlacowe.DodatkiPlacowe_AddNew(DodatekPlacowy)
+                                                                                        If Rejestr_Importuj_Zerowe And DodatekPlacowy.Wartosc_1 = 0 Or Not DodatekPlacowy.Wartosc_1 = 0 Then pDodatkiPlacowe.DodatkiPlacowe_AddNew(DodatekPlacowy)
                                                                                 End Select
                                                                             Next
                                                                         Case "ListaDietaWirtualna".ToUpper
@@ -222,7 +222,7 @@ Partial Public Class Form1
                                                                                                             ' order inside the settlement does not matter.
                                                                                                             ' Without wyl_kwota_PLN, Wartosc_1 is unset, this
                                                                                                             ' test throws, and the import ends.
-                                                                                                            If (Rejestr_Import_ZeroweSkP And DodatekPlacowy.Wartosc_1.Replace(".", ",") = 0 Or Not DodatekPlacowy.Wartosc_1.Replace(".", ",") = 0) Then pDodatkiPlacowe.DodatkiPlacowe_AddNew(DodatekPlacowy)
+                                                                                                            If (Rejestr_Importuj_Zerowe And DodatekPlacowy.Wartosc_1.Replace(".", ",") = 0 Or Not DodatekPlacowy.Wartosc_1.Replace(".", ",") = 0) Then pDodatkiPlacowe.DodatkiPlacowe_AddNew(DodatekPlacowy)
                                                                                                     End Select
                                                                                                 Next
                                                                                         End Select
@@ -275,7 +275,7 @@ Partial Public Class Form1
                                                                                                     ' element order inside it does not matter. An entry
                                                                                                     ' without an amount adds nothing. The same And/Or rule
                                                                                                     ' as above decides whether a zero is kept.
-                                                                                                    If DodatekPlacowy.Wartosc_1 IsNot Nothing AndAlso (Rejestr_Import_ZeroweSkP And DodatekPlacowy.Wartosc_1.Replace(".", ",") = 0 Or Not DodatekPlacowy.Wartosc_1.Replace(".", ",") = 0) Then pDodatkiPlacowe.DodatkiPlacowe_AddNew(DodatekPlacowy)
+                                                                                                    If DodatekPlacowy.Wartosc_1 IsNot Nothing AndAlso (Rejestr_Importuj_Zerowe And DodatekPlacowy.Wartosc_1.Replace(".", ",") = 0 Or Not DodatekPlacowy.Wartosc_1.Replace(".", ",") = 0) Then pDodatkiPlacowe.DodatkiPlacowe_AddNew(DodatekPlacowy)
                                                                                                 End If
                                                                                             Next
                                                                                         End If
@@ -306,9 +306,9 @@ Partial Public Class Form1
                 ' before the failure stay in pDodatkiPlacowe.
                 JK_Bibliotekax_4.Module_Komunikat.JK_Komunikat(JK_Bibliotekax_4.JK_Funkcje_Graficzne._Tlo.Zielony, JK_Bibliotekax_4.JK_Funkcje_Graficzne._Ikona.Blad, "Błąd dekodowania danych pliku XML", ex.Message, "", JK_Bibliotekax_4.JK_Funkcje_Graficzne._Button_Ikona.OK, "", JK_Bibliotekax_4.JK_Funkcje_Graficzne._Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", JK_Bibliotekax_4.JK_Funkcje_Graficzne._Button_Ikona.Brak, Nothing)
             End Try
-        Catch ex3 As Exception
+        Catch ex As Exception
             ' Reached by a parse failure in LoadXml. Nothing has been added at that point.
-            JK_Bibliotekax_4.Module_Komunikat.JK_Komunikat(JK_Bibliotekax_4.JK_Funkcje_Graficzne._Tlo.Zielony, JK_Bibliotekax_4.JK_Funkcje_Graficzne._Ikona.Blad, "Błąd struktury XML", "Błąd struktury XML " + ex3.Message, "", JK_Bibliotekax_4.JK_Funkcje_Graficzne._Button_Ikona.OK, "", JK_Bibliotekax_4.JK_Funkcje_Graficzne._Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", JK_Bibliotekax_4.JK_Funkcje_Graficzne._Button_Ikona.Brak, Nothing)
+            JK_Bibliotekax_4.Module_Komunikat.JK_Komunikat(JK_Bibliotekax_4.JK_Funkcje_Graficzne._Tlo.Zielony, JK_Bibliotekax_4.JK_Funkcje_Graficzne._Ikona.Blad, "Błąd struktury XML", "Błąd struktury XML " + ex.Message, "", JK_Bibliotekax_4.JK_Funkcje_Graficzne._Button_Ikona.OK, "", JK_Bibliotekax_4.JK_Funkcje_Graficzne._Button_Ikona.Brak, True, -1, DialogResult.OK, -1, "", JK_Bibliotekax_4.JK_Funkcje_Graficzne._Button_Ikona.Brak, Nothing)
         End Try
     End Sub
 End Class

@@ -78,13 +78,13 @@ Partial Public Class Form1
             Dim tabela As New DataTable
             Dim polaczenieOLE As New OleDb.OleDbConnection(strConOLE)
             polaczenieOLE.Open()
-            Dim poleceniOLE As New OleDb.OleDbCommand(strSELECT_XLS, polaczenieOLE)
-            Dim adapterOLE As New OleDb.OleDbDataAdapter(poleceniOLE)
+            Dim polecenieOLE As New OleDb.OleDbCommand(strSELECT_XLS, polaczenieOLE)
+            Dim adapterOLE As New OleDb.OleDbDataAdapter(polecenieOLE)
             Try
                 adapterOLE.Fill(tabela)
             Finally
                 adapterOLE.Dispose()
-                poleceniOLE.Dispose()
+                polecenieOLE.Dispose()
                 polaczenieOLE.Close()
                 polaczenieOLE.Dispose()
             End Try
@@ -95,10 +95,10 @@ Partial Public Class Form1
             Try
                 ' These are set from the month dialog. Cancelling it stops the import with nothing
                 ' read.
-                Dim pDataOd_nowe_pole As DateTime = Now
-                Dim pDataDo_nowe_pole As DateTime = Now
+                Dim pDataOd As DateTime = Now
+                Dim pDataDo As DateTime = Now
 
-                Dim pClickedXLS As DataRow
+                Dim pWierszXLS As DataRow
                 Dim pColumn As DataColumn
 
                 If pTyp_Pliku <> "Plik R-ZW" Then
@@ -110,25 +110,25 @@ Partial Public Class Form1
                         If .ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
                             ' Expects "rrrr-mm". Input without a dash makes the index throw, and
                             ' the import stops through the inner catch.
-                            pDataOd_nowe_pole = .TextBox.Text.Split("-")(0) & "-" & .TextBox.Text.Split("-")(1) & "-01"
+                            pDataOd = .TextBox.Text.Split("-")(0) & "-" & .TextBox.Text.Split("-")(1) & "-01"
                             ' Must follow the line above, because the last day is taken from the
                             ' first day plus one month minus one day. For month 02 in a leap year
                             ' this gives day 29.
-                            pDataDo_nowe_pole = .TextBox.Text.Split("-")(0) & "-" & .TextBox.Text.Split("-")(1) & "-" & Format(pDataOd_nowe_pole.AddMonths(1).AddDays(-1).Day, "00")
+                            pDataDo = .TextBox.Text.Split("-")(0) & "-" & .TextBox.Text.Split("-")(1) & "-" & Format(pDataOd.AddMonths(1).AddDays(-1).Day, "00")
                         Else
                             Exit Sub
                         End If
                     End With
                 End If
 
-                For Each pClickedXLS In tabela.Rows
+                For Each pWierszXLS In tabela.Rows
 
                     If pTyp_Pliku = "Plik R-ZW" Then
                         ' R-ZW files carry their own month per row, so the period is rebuilt for
                         ' each row. The & "" turns an empty cell into an empty string.
-                        Dim pData_OD As Date = Module_JK_Funkcje.JK_Data_Parse(pClickedXLS.Item("Miesiąc") & "", "")
-                        pDataOd_nowe_pole = Format(Year(pData_OD), "0000") & "-" & Format(Month(pData_OD), "00") & "-01"
-                        pDataDo_nowe_pole = Format(Year(pData_OD), "0000") & "-" & Format(Month(pData_OD), "00") & "-" & Format(pDataOd_nowe_pole.AddMonths(1).AddDays(-1).Day, "00")
+                        Dim pData_OD As Date = Module_JK_Funkcje.JK_Data_Parse(pWierszXLS.Item("Miesiąc") & "", "")
+                        pDataOd = Format(Year(pData_OD), "0000") & "-" & Format(Month(pData_OD), "00") & "-01"
+                        pDataDo = Format(Year(pData_OD), "0000") & "-" & Format(Month(pData_OD), "00") & "-" & Format(pDataOd.AddMonths(1).AddDays(-1).Day, "00")
 
                     ElseIf pTyp_Pliku = "Plik R-ZRRZ" Then
 
@@ -139,7 +139,7 @@ Partial Public Class Form1
                         ' Identifying columns are skipped, compared without regard to case. The
                         ' list is the same for every file type, so any other extra column is
                         ' imported as a supplement. An empty cell adds no supplement.
-                        If pColumn.ColumnName.ToUpper <> "Kierowca".ToUpper And pColumn.ColumnName.ToUpper <> "Nazwa kierowcy".ToUpper And pColumn.ColumnName.ToUpper <> "Miesiąc".ToUpper And pColumn.ColumnName.ToUpper <> "Typ umowy".ToUpper And pColumn.ColumnName.ToUpper <> "Typ".ToUpper And pColumn.ColumnName.ToUpper <> "Nazwa".ToUpper And pColumn.ColumnName.ToUpper <> "Ilość".ToUpper And pColumn.ColumnName.ToUpper <> "Stawka".ToUpper And pColumn.ColumnName.ToUpper <> "Waluta".ToUpper And pColumn.ColumnName.ToUpper <> "Kurs".ToUpper And pColumn.ColumnName.ToUpper <> "Data kursu".ToUpper AndAlso Not IsDBNull(pClickedXLS.Item(pColumn.ColumnName)) Then
+                        If pColumn.ColumnName.ToUpper <> "Kierowca".ToUpper And pColumn.ColumnName.ToUpper <> "Nazwa kierowcy".ToUpper And pColumn.ColumnName.ToUpper <> "Miesiąc".ToUpper And pColumn.ColumnName.ToUpper <> "Typ umowy".ToUpper And pColumn.ColumnName.ToUpper <> "Typ".ToUpper And pColumn.ColumnName.ToUpper <> "Nazwa".ToUpper And pColumn.ColumnName.ToUpper <> "Ilość".ToUpper And pColumn.ColumnName.ToUpper <> "Stawka".ToUpper And pColumn.ColumnName.ToUpper <> "Waluta".ToUpper And pColumn.ColumnName.ToUpper <> "Kurs".ToUpper And pColumn.ColumnName.ToUpper <> "Data kursu".ToUpper AndAlso Not IsDBNull(pWierszXLS.Item(pColumn.ColumnName)) Then
 
                             pDodatek = New DodatkiPlacowe_Class.DodatekPlacowy
 
@@ -147,26 +147,26 @@ Partial Public Class Form1
                                 ' R-RES files name the driver in "Kierowca", the others in "Nazwa
                                 ' kierowcy". The whole name goes into the surname and the first
                                 ' name stays empty. A missing column throws and ends the import.
-                                pDodatek.Prac_Nazwisko = pClickedXLS.Item("Kierowca") & ""
+                                pDodatek.Prac_Nazwisko = pWierszXLS.Item("Kierowca") & ""
                             Else
-                                pDodatek.Prac_Nazwisko = pClickedXLS.Item("Nazwa kierowcy") & ""
+                                pDodatek.Prac_Nazwisko = pWierszXLS.Item("Nazwa kierowcy") & ""
                             End If
 
                             pDodatek.Prac_Imie = ""
-                            pDodatek.Wyplacaj_DataOd = pDataOd_nowe_pole
-                            pDodatek.Wyplacaj_DataDo = pDataDo_nowe_pole
+                            pDodatek.Wyplacaj_DataOd = pDataOd
+                            pDodatek.Wyplacaj_DataDo = pDataDo
                             pDodatek.Wyplacaj_Na_Liscie = ""
 
-                            If TypeOf pClickedXLS.Item(pColumn.ColumnName) Is Double Then
+                            If TypeOf pWierszXLS.Item(pColumn.ColumnName) Is Double Then
                                 ' IIf evaluates both branches, so the value is read and converted
                                 ' even when rounding is off. With rounding, 0.125 becomes 0.13
                                 ' (away from zero).
-                                pDodatek.Wartosc_1 = IIf(pZaokraglac, Math.Round(pClickedXLS.Item(pColumn.ColumnName), 2, MidpointRounding.AwayFromZero), pClickedXLS.Item(pColumn.ColumnName))
+                                pDodatek.Wartosc_1 = IIf(pZaokraglac, Math.Round(pWierszXLS.Item(pColumn.ColumnName), 2, MidpointRounding.AwayFromZero), pWierszXLS.Item(pColumn.ColumnName))
                             Else
                                 ' Text values are converted by CDbl with the current culture, so
                                 ' dots are first turned into commas. Non-numeric text throws, which
                                 ' stops the whole import.
-                                pDodatek.Wartosc_1 = IIf(pZaokraglac, Math.Round(CDbl(pClickedXLS.Item(pColumn.ColumnName).Replace(".", ",")), 2, MidpointRounding.AwayFromZero), CDbl(pClickedXLS.Item(pColumn.ColumnName).Replace(".", ",")))
+                                pDodatek.Wartosc_1 = IIf(pZaokraglac, Math.Round(CDbl(pWierszXLS.Item(pColumn.ColumnName).Replace(".", ",")), 2, MidpointRounding.AwayFromZero), CDbl(pWierszXLS.Item(pColumn.ColumnName).Replace(".", ",")))
                             End If
                             pDodatek.Dodatek_Akronim = pColumn.ColumnName
                             pDodatek.Dodatek_Nazwa = pColumn.ColumnName
@@ -227,13 +227,13 @@ Partial Public Class Form1
             ' Any registry value other than "Akronim" makes the lookup use the name column.
             pOPT = IIf(Rejestr_Odczytaj("Odszukuj strefy w OPT po <Akronim/Nazwa>", False).ToString.Trim.ToUpper = "Akronim".ToUpper, "DST_Akronim", "DST_Nazwa")
             Dim pTabela_OPT As DataTable = Tabela_Select(" DST_Akronim, DST_Nazwa ", "CDN.DefinicjeStref", " DST_Nieaktywny = 0 ", pOPT, False, 0)
-            For Each pClickedOPT As DataRow In pTabela_OPT.Rows
-                JK_Form_Mapowanie_slim.Wartosci_Dol.Add(pClickedOPT(pOPT))
+            For Each pWierszOPT As DataRow In pTabela_OPT.Rows
+                JK_Form_Mapowanie_slim.Wartosci_Dol.Add(pWierszOPT(pOPT))
             Next
-            For Each pClickedPLIK As DataGridViewRow In DGV_Dane.Rows
+            For Each pWierszPLIK As DataGridViewRow In DGV_Dane.Rows
                 ' Only zone values have single quotes doubled, so a zone with an apostrophe is
                 ' listed with it doubled.
-                Dim pWartosc As String = pClickedPLIK.Cells("strefa").Value.ToString.Replace("'", "''").Trim
+                Dim pWartosc As String = pWierszPLIK.Cells("strefa").Value.ToString.Replace("'", "''").Trim
                 ' A value like "Nocna [N1]" is reduced to "N1". Without a closing bracket,
                 ' everything after "[" is kept.
                 If InStr(pWartosc, "[") > 0 Then
@@ -253,11 +253,11 @@ Partial Public Class Form1
             JK_Form_Mapowanie_slim.Mapowania_Symbol = "KiP_Nieobecnosci"
             pOPT = IIf(Rejestr_Odczytaj("Odszukuj nieobecności w OPT po <Akronim/Nazwa>", False).ToString.Trim.ToUpper = "Akronim".ToUpper, "TNB_Akronim", "TNB_Nazwa")
             Dim pTabela_OPT As DataTable = Tabela_Select(" TNB_Akronim, TNB_Nazwa ", "CDN.TypNieobec", " TNB_Nieaktywny = 0 ", pOPT, False, 0)
-            For Each pClickedOPT As DataRow In pTabela_OPT.Rows
-                JK_Form_Mapowanie_slim.Wartosci_Dol.Add(pClickedOPT(pOPT))
+            For Each pWierszOPT As DataRow In pTabela_OPT.Rows
+                JK_Form_Mapowanie_slim.Wartosci_Dol.Add(pWierszOPT(pOPT))
             Next
-            For Each pClickedPLIK As DataGridViewRow In DGV_Dane.Rows
-                Dim pWartosc As String = pClickedPLIK.Cells("nieobecność").Value.ToString.Trim
+            For Each pWierszPLIK As DataGridViewRow In DGV_Dane.Rows
+                Dim pWartosc As String = pWierszPLIK.Cells("nieobecność").Value.ToString.Trim
                 If InStr(pWartosc, "[") > 0 Then
                     pWartosc = Mid(pWartosc, InStr(pWartosc, "[") + 1).Trim
                     If InStr(pWartosc, "]") > 0 Then
@@ -277,11 +277,11 @@ Partial Public Class Form1
             ' No active filter here. An empty name falls back to the description and vice versa,
             ' so either lookup column is filled.
             Dim pTabela_OPT As DataTable = Tabela_Select("Atk_AtkId, " & " case when Atk_Nazwa='' then Atk_Opis else Atk_Nazwa end as Atk_Nazwa, " & " case when Atk_Opis='' then Atk_Nazwa else Atk_Opis end as Atk_Opis", "CDN.OAtrybutyKlasy", "", "", False, 0)
-            For Each pClickedOPT As DataRow In pTabela_OPT.Rows
-                JK_Form_Mapowanie_slim.Wartosci_Dol.Add(pClickedOPT(pOPT))
+            For Each pWierszOPT As DataRow In pTabela_OPT.Rows
+                JK_Form_Mapowanie_slim.Wartosci_Dol.Add(pWierszOPT(pOPT))
             Next
-            For Each pClickedPLIK As DataGridViewRow In DGV_Dane.Rows
-                Dim pWartosc As String = pClickedPLIK.Cells("atrybut").Value.ToString.Trim
+            For Each pWierszPLIK As DataGridViewRow In DGV_Dane.Rows
+                Dim pWartosc As String = pWierszPLIK.Cells("atrybut").Value.ToString.Trim
                 If InStr(pWartosc, "[") > 0 Then
                     pWartosc = Mid(pWartosc, InStr(pWartosc, "[") + 1).Trim
                     If InStr(pWartosc, "]") > 0 Then
@@ -299,11 +299,11 @@ Partial Public Class Form1
             JK_Form_Mapowanie_slim.Mapowania_Symbol = "KiP_DodatkiPlacowe"
             pOPT = IIf(Rejestr_Odczytaj("Odszukuj dodatki w OPT po <Skrót/Nazwa>", False).ToString.Trim.ToUpper = "Skrót".ToUpper, "TWP_Skrot", "TWP_Nazwa")
             Dim pTabela_OPT As DataTable = Tabela_Select(" TWP_Skrot, " & "TWP_Nazwa ", "CDN.TypWyplata", " TWP_Nieaktywny = 0 and TWP_Umowa in (0,2) ", pOPT, False, 0)
-            For Each pClickedOPT As DataRow In pTabela_OPT.Rows
-                JK_Form_Mapowanie_slim.Wartosci_Dol.Add(pClickedOPT(pOPT))
+            For Each pWierszOPT As DataRow In pTabela_OPT.Rows
+                JK_Form_Mapowanie_slim.Wartosci_Dol.Add(pWierszOPT(pOPT))
             Next
-            For Each pClickedPLIK As DataGridViewRow In DGV_Dane.Rows
-                Dim pWartosc As String = pClickedPLIK.Cells("dodatek").Value.ToString.Trim
+            For Each pWierszPLIK As DataGridViewRow In DGV_Dane.Rows
+                Dim pWartosc As String = pWierszPLIK.Cells("dodatek").Value.ToString.Trim
                 If InStr(pWartosc, "[") > 0 Then
 
                     pWartosc = Mid(pWartosc, InStr(pWartosc, "[") + 1).Trim

@@ -38,8 +38,8 @@ Partial Public Class Form1
         ComboBox_Lista.Items.Add("")
         ' Only active definitions of class 600 are listed.
         Dim Tabela As DataTable = Tabela_Select("DDf_Symbol", "CDN.DokDefinicje", " DDf_Nieaktywna = 0 and (DDf_Klasa = 600)  ", "", False, 0)
-        For Each Wiersz_Pracownicy As DataRow In Tabela.Rows
-            ComboBox_Lista.Items.Add(Wiersz_Pracownicy("DDf_Symbol"))
+        For Each Wiersz_Definicji As DataRow In Tabela.Rows
+            ComboBox_Lista.Items.Add(Wiersz_Definicji("DDf_Symbol"))
         Next
     End Sub
 

@@ -102,29 +102,29 @@ Partial Public Class Form1
                         dt.Rows(dt.Rows.Count - 1)("od") = DzienPracy.GodzinaOd
                         dt.Rows(dt.Rows.Count - 1)("do") = DzienPracy.GodzinaDo
 
-                        'w tym miejscu zamieniamy strefę pracy na akronim/nazwę z CDN-a DefinicjeSref (wczytane do tabeli tblStrefyPracy)
-                        Dim Element_Sref As String = "błąd odszukania strefy pracy"
+                        'w tym miejscu zamieniamy strefę pracy na akronim/nazwę z CDN-a DefinicjeStref (wczytane do tabeli tblStrefyPracy)
+                        Dim Element_Strefy As String = "błąd odszukania strefy pracy"
 
                         ' The saved mapping wins over a direct dictionary match.
                         ' DataTable.Select compares case-insensitively by default, so the raw
                         ' value is enough there.
                         If ds.ContainsKey(DzienPracy.StrefaPracy.Trim.ToUpper) Then
-                            Element_Sref = ds.Item(DzienPracy.StrefaPracy.Trim.ToUpper)
+                            Element_Strefy = ds.Item(DzienPracy.StrefaPracy.Trim.ToUpper)
                         Else
                             ' Quotes are doubled for the DataTable filter expression, not for
                             ' SQL.
                             Dim Wiersze() As Data.DataRow = tblStrefyPracy.Select(Pole_Slownika & " = '" & DzienPracy.StrefaPracy.Trim.Replace("'", "''") & "' ")
                             If Wiersze.Length > 0 Then
-                                Element_Sref = Wiersze(0).Item(Pole_Slownika)
+                                Element_Strefy = Wiersze(0).Item(Pole_Slownika)
                             Else
                                 ' An unmatched zone keeps the error text, with the source
                                 ' value in brackets on a new line, e.g. " [Z1]". This makes
                                 ' the row visible in the grid.
-                                Element_Sref = Element_Sref & vbNewLine & " [" & DzienPracy.StrefaPracy.Trim & "]"
+                                Element_Strefy = Element_Strefy & vbNewLine & " [" & DzienPracy.StrefaPracy.Trim & "]"
                             End If
                         End If
 
-                        dt.Rows(dt.Rows.Count - 1)("strefa") = Element_Sref
+                        dt.Rows(dt.Rows.Count - 1)("strefa") = Element_Strefy
                         ' Codes: P for worked, S for Saturday, W for free. A free day that
                         ' carries an overtime-collection code shows that code instead of W.
                         ' Any other day type leaves the column empty.
@@ -222,20 +222,20 @@ Partial Public Class Form1
                         dt.Rows(dt.Rows.Count - 1)("do") = Format(NieObecnosc.DataDo, "yyyy-MM-dd")
 
                         'sprawdzamy czy dla tej nieobecności mamy mapowanie
-                        Dim Element_Sred_Nb As String = "błąd odszukania nieobecności"
+                        Dim Element_Nieobecnosci As String = "błąd odszukania nieobecności"
 
                         If ds.ContainsKey(NieObecnosc.Rodzaj_NieObecnosc.Trim.ToUpper) Then
-                            Element_Sred_Nb = ds.Item(NieObecnosc.Rodzaj_NieObecnosc.Trim.ToUpper)
+                            Element_Nieobecnosci = ds.Item(NieObecnosc.Rodzaj_NieObecnosc.Trim.ToUpper)
                         Else
                             Dim Wiersze() As Data.DataRow = tblNieobecnosci.Select(Pole_Slownika & " = '" & NieObecnosc.Rodzaj_NieObecnosc.Trim.Replace("'", "''") & "' ")
                             If Wiersze.Length > 0 Then
-                                Element_Sred_Nb = Wiersze(0).Item(Pole_Slownika)
+                                Element_Nieobecnosci = Wiersze(0).Item(Pole_Slownika)
                             Else
-                                Element_Sred_Nb = Element_Sred_Nb & vbNewLine & " [" & NieObecnosc.Rodzaj_NieObecnosc.Trim & "]"
+                                Element_Nieobecnosci = Element_Nieobecnosci & vbNewLine & " [" & NieObecnosc.Rodzaj_NieObecnosc.Trim & "]"
                             End If
                         End If
 
-                        dt.Rows(dt.Rows.Count - 1)("nieobecność") = Element_Sred_Nb
+                        dt.Rows(dt.Rows.Count - 1)("nieobecność") = Element_Nieobecnosci
                     Catch ex As FileIO.MalformedLineException
                         Label_Ostatnio.Text = "nie udało się poprawnie zaimportować danych!"
                     End Try

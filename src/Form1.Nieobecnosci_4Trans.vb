@@ -10,13 +10,13 @@ Partial Public Class Form1
     Public Sub import_4Trans_nieobecnosci()
 
 
-        Dim Encoding2 As System.Text.Encoding = System.Text.Encoding.UTF8
+        Dim Kodowanie As System.Text.Encoding = System.Text.Encoding.UTF8
 
 
-        Dim MySr3 As System.IO.StreamReader = New System.IO.StreamReader(OpenFileDialog1.FileName, Encoding2)
+        Dim Czytnik As System.IO.StreamReader = New System.IO.StreamReader(OpenFileDialog1.FileName, Kodowanie)
 
-        Dim strXML As String = MySr3.ReadToEnd()
-        MySr3.Close()
+        Dim strXML As String = Czytnik.ReadToEnd()
+        Czytnik.Close()
 
 
         ' Every escaped ampersand becomes a single space before parsing, so "A&amp;B" loads as "A
@@ -28,22 +28,22 @@ Partial Public Class Form1
 
         ' The setting is trimmed and uppercased so it matches the uppercased element names; a
         ' value matching no known key and not NAZWISKO_IMIE leaves the identifier empty.
-        Dim Akronim_Pracowniak As String = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Identyfikator pracownika używany jako akronim pracownika w Optimie", False).ToString.Trim.ToUpper
+        Dim Akronim_Pracownika As String = JK_Bibliotekax_4.JK_Rejestry.Rejestr_Odczytaj("Identyfikator pracownika używany jako akronim pracownika w Optimie", False).ToString.Trim.ToUpper
 
         Try
 
-            Dim xmlNIEobecnosci As New Xml.XmlDocument
+            Dim xmlNieobecnosci As New Xml.XmlDocument
             ' With no resolver, external DTDs or entities referenced by the file are not fetched
             ' while loading.
-            xmlNIEobecnosci.XmlResolver = Nothing
+            xmlNieobecnosci.XmlResolver = Nothing
 
-            xmlNIEobecnosci.LoadXml(strXML)
+            xmlNieobecnosci.LoadXml(strXML)
 
             Try
 
                 ' Enumerating the document yields its top-level nodes; the type check skips the
                 ' declaration and comments and keeps the root element.
-                For Each xmlSTRUCT As Object In xmlNIEobecnosci
+                For Each xmlSTRUCT As Object In xmlNieobecnosci
 
                     If (TypeOf xmlSTRUCT Is Xml.XmlElement) Then
 
@@ -55,42 +55,42 @@ Partial Public Class Form1
                                 For Each xmlELEMENT_SysKierowca As Xml.XmlElement In xmlELEMENT_TRozListaKierowca
                                     If xmlELEMENT_SysKierowca.Name.ToUpper = "TSysKierowca".ToUpper Then
 
-                                        Dim KieroWcaID As String = ""
-                                        Dim KieroWca_imie As String = ""
-                                        Dim KieroWca_nazwisko As String = ""
-                                        Dim KieroWca_Identyfikator As String = ""
+                                        Dim KierowcaID As String = ""
+                                        Dim Kierowca_imie As String = ""
+                                        Dim Kierowca_nazwisko As String = ""
+                                        Dim Kierowca_Identyfikator As String = ""
 
                                         For Each xmlK_ELEMENT_SysKierowca As Xml.XmlElement In xmlELEMENT_SysKierowca
 
                                             Select Case xmlK_ELEMENT_SysKierowca.Name.ToUpper
 
                                                 Case "id".ToUpper
-                                                    KieroWcaID = xmlK_ELEMENT_SysKierowca.InnerText.Trim
+                                                    KierowcaID = xmlK_ELEMENT_SysKierowca.InnerText.Trim
 
                                                 Case "imie".ToUpper
-                                                    KieroWca_imie = xmlK_ELEMENT_SysKierowca.InnerText.Trim
+                                                    Kierowca_imie = xmlK_ELEMENT_SysKierowca.InnerText.Trim
 
                                                 ' The second given name is matched but deliberately
                                                 ' not stored.
                                                 Case "imie2".ToUpper
 
                                                 Case "nazwisko".ToUpper
-                                                    KieroWca_nazwisko = xmlK_ELEMENT_SysKierowca.InnerText.Trim
+                                                    Kierowca_nazwisko = xmlK_ELEMENT_SysKierowca.InnerText.Trim
 
                                                 Case "kod_uniwersalny_eksport".ToUpper
-                                                    If Akronim_Pracowniak = "kod_uniwersalny_eksport".ToUpper Then KieroWca_Identyfikator = xmlK_ELEMENT_SysKierowca.InnerText.Trim
+                                                    If Akronim_Pracownika = "kod_uniwersalny_eksport".ToUpper Then Kierowca_Identyfikator = xmlK_ELEMENT_SysKierowca.InnerText.Trim
 
                                                 Case "kod_r2_platnik".ToUpper
-                                                    If Akronim_Pracowniak = "kod_r2_platnik".ToUpper Then KieroWca_Identyfikator = xmlK_ELEMENT_SysKierowca.InnerText.Trim
+                                                    If Akronim_Pracownika = "kod_r2_platnik".ToUpper Then Kierowca_Identyfikator = xmlK_ELEMENT_SysKierowca.InnerText.Trim
 
                                                 Case "kod_enova".ToUpper
-                                                    If Akronim_Pracowniak = "kod_enova".ToUpper Then KieroWca_Identyfikator = xmlK_ELEMENT_SysKierowca.InnerText.Trim
+                                                    If Akronim_Pracownika = "kod_enova".ToUpper Then Kierowca_Identyfikator = xmlK_ELEMENT_SysKierowca.InnerText.Trim
 
                                                 Case "kod_system1".ToUpper
-                                                    If Akronim_Pracowniak = "kod_system1".ToUpper Then KieroWca_Identyfikator = xmlK_ELEMENT_SysKierowca.InnerText.Trim
+                                                    If Akronim_Pracownika = "kod_system1".ToUpper Then Kierowca_Identyfikator = xmlK_ELEMENT_SysKierowca.InnerText.Trim
 
                                                 Case "nr_sluzbowy".ToUpper
-                                                    If Akronim_Pracowniak = "nr_sluzbowy".ToUpper Then KieroWca_Identyfikator = xmlK_ELEMENT_SysKierowca.InnerText.Trim
+                                                    If Akronim_Pracownika = "nr_sluzbowy".ToUpper Then Kierowca_Identyfikator = xmlK_ELEMENT_SysKierowca.InnerText.Trim
 
                                                 Case "FRozListaNieobecnosc".ToUpper
 
@@ -99,22 +99,22 @@ Partial Public Class Form1
                                                             Dim pNieObecnosc As New JK_Bibliotekax_4.JK_Struktury.NieObecnosci_Class.NieObecnosc
 
                                                             ' The driver's id element must come before its
-                                                            ' absence list; otherwise KieroWcaID is still empty,
+                                                            ' absence list; otherwise KierowcaID is still empty,
                                                             ' CInt throws, and the inner handler stops the whole
                                                             ' import.
-                                                            pNieObecnosc.PracID = CInt(KieroWcaID)
-                                                            pNieObecnosc.Prac_Imie = KieroWca_imie
-                                                            pNieObecnosc.Prac_Nazwisko = KieroWca_nazwisko
+                                                            pNieObecnosc.PracID = CInt(KierowcaID)
+                                                            pNieObecnosc.Prac_Imie = Kierowca_imie
+                                                            pNieObecnosc.Prac_Nazwisko = Kierowca_nazwisko
                                                             ' With surname X and first name Y the identifier is
                                                             ' "X Y".
-                                                            If Akronim_Pracowniak = "nazwisko_imie".ToUpper Then
-                                                                pNieObecnosc.Prac_Identyfikator = KieroWca_nazwisko & " " & KieroWca_imie
+                                                            If Akronim_Pracownika = "nazwisko_imie".ToUpper Then
+                                                                pNieObecnosc.Prac_Identyfikator = Kierowca_nazwisko & " " & Kierowca_imie
                                                             Else
                                                                 ' Only the identifier elements read before this
                                                                 ' absence list count, so the chosen key must also
                                                                 ' precede FRozListaNieobecnosc in the driver
                                                                 ' element.
-                                                                pNieObecnosc.Prac_Identyfikator = KieroWca_Identyfikator
+                                                                pNieObecnosc.Prac_Identyfikator = Kierowca_Identyfikator
                                                             End If
 
                                                             For Each xmlFRozListaNieobecnosc_TRozNieobecnosc As Xml.XmlElement In xmlN_ELEMENT_TRozListaNieobecnosc

@@ -79,8 +79,8 @@ Partial Public Class Form1
                         If _Kontynuuj = True Then
 
                            Dim Czas As OP_KALBLib.CzasPracyClass = Prac.CzasPracy()
-                           Dim Abs As OP_KALBLib.ZestawieniaCzasuPracy = Czas.Zestawienia()
-                           Dim ObiektZestawienieCzasu As OP_KALBLib.ZestCzasuPracy = Abs.AddNew()
+                           Dim Zestawienia_Czasu As OP_KALBLib.ZestawieniaCzasuPracy = Czas.Zestawienia()
+                           Dim ObiektZestawienieCzasu As OP_KALBLib.ZestCzasuPracy = Zestawienia_Czasu.AddNew()
                            ObiektZestawienieCzasu.Okres.Od = CDate(row("data od"))
                            ObiektZestawienieCzasu.Okres.Do = CDate(row("data do"))
 
@@ -170,14 +170,14 @@ Partial Public Class Form1
                            _ID_PraDni = Tabela_Pracow_Praca_Dni.Rows(0)("PPR_PprId")
                         End If
 
-                        Dim _ID_PGR_ID_Dodatku As Integer = 1
+                        Dim _PGR_Lp As Integer = 1
 
                         Dim Tabela_Praca_DniGodz As DataTable = JK_Bibliotekax_4.Module_JK_Tabele.Tabela_Select("isnull(MAX(PGR_Lp),0) AS LP", "CDN.PracPracaDniGodz", "PGR_PprId = " & _ID_PraDni, "", False, 0)
                         If Tabela_Praca_DniGodz.Rows.Count > 0 Then
-                           _ID_PGR_ID_Dodatku = Tabela_Praca_DniGodz.Rows(0)("LP") + 1
+                           _PGR_Lp = Tabela_Praca_DniGodz.Rows(0)("LP") + 1
                         End If
 
-                        parametry = _ID_PraDni & "," & _ID_PGR_ID_Dodatku & ",'" & godz_od & "','" & godz_do & "'," & JK_DstId & ",1,1,'',1"
+                        parametry = _ID_PraDni & "," & _PGR_Lp & ",'" & godz_od & "','" & godz_do & "'," & JK_DstId & ",1,1,'',1"
                         If JK_Bibliotekax_4.Module_JK_Tabele.Tabela_Insert("CDN.PracPracaDniGodz", "PGR_PprId, PGR_Lp, PGR_OdGodziny, PGR_DoGodziny, PGR_Strefa, PGR_DzlId, PGR_PrjId, PGR_Uwagi, PGR_OdbNadg", parametry, "PGR_PgrId", "PGR_PgrId", False, 0) <> 0 Then
                            row("status") = "zaimportowano"
                         Else
@@ -199,9 +199,9 @@ Partial Public Class Form1
                'pobierz mapowania
                Dim _Filtr1 As String = " JK_Mapowania.JK_Mapowania_Format = '" & IIf(RB_4Trans.Checked = True, "4Trans", "SuperTacho") & "' and " & " JK_Mapowania.JK_Mapowania_Aplikacja = '" & My.Application.Info.AssemblyName & "' and " & " JK_Mapowania_Symbol = '" & "KiP_Nieobecnosci" & "' and JK_Mapowania_Akronim_Bazy = '" & JK_Bibliotekax_4.Module_JK_Tabele._Serwer_Baza_Akronim & "' "
 
-               Dim Slownik_MapEtatow As New Dictionary(Of String, String)
+               Dim Slownik_Nieobecnosci_Mapowania As New Dictionary(Of String, String)
                For Each row_Mapowania As System.Data.DataRow In JK_Bibliotekax_4.Module_JK_Tabele.Tabela_Select("JK_Mapowania_WartoscLewa, JK_Mapowania_WartoscPrawa", "JK_Mapowania INNER JOIN JK_Mapowania_Elem ON JK_Mapowania.JK_Mapowania_ID = JK_Mapowania_Elem.JK_MapowaniaID", _Filtr1, "", True, 0).Rows
-                  Slownik_MapEtatow.Add(row_Mapowania("JK_Mapowania_WartoscLewa").ToString.Trim.ToUpper, row_Mapowania("JK_Mapowania_WartoscPrawa"))
+                  Slownik_Nieobecnosci_Mapowania.Add(row_Mapowania("JK_Mapowania_WartoscLewa").ToString.Trim.ToUpper, row_Mapowania("JK_Mapowania_WartoscPrawa"))
                Next
 
                Dim _Pobierz_Nazwy_Akronimy As String = IIf(JK_Rejestry.Rejestr_Odczytaj("Odszukuj nieobecności w OPT po <Akronim/Nazwa>", False).ToString.Trim.ToUpper = "Akronim".ToUpper, "TNB_Akronim", "TNB_Nazwa")
@@ -217,8 +217,8 @@ Partial Public Class Form1
                      If Tabela_Pracow.Rows.Count > 0 Then
 
                         Dim Nieobecnosc_Nazwa As String = row("nieobecność")
-                        If Slownik_MapEtatow.ContainsKey(Nieobecnosc_Nazwa.Trim.ToUpper) = True Then
-                           Nieobecnosc_Nazwa = Slownik_MapEtatow(Nieobecnosc_Nazwa.Trim.ToUpper)
+                        If Slownik_Nieobecnosci_Mapowania.ContainsKey(Nieobecnosc_Nazwa.Trim.ToUpper) = True Then
+                           Nieobecnosc_Nazwa = Slownik_Nieobecnosci_Mapowania(Nieobecnosc_Nazwa.Trim.ToUpper)
                         End If
 
                         Dim Tabela_Nieobecnosc As DataTable = JK_Bibliotekax_4.Module_JK_Tabele.Tabela_Select("TNB_TnbId, TNB_Akronim, TNB_Nazwa", "CDN.TypNieobec", "TNB_Nieaktywny=0 and rtrim(" & _Pobierz_Nazwy_Akronimy & ") = '" & Nieobecnosc_Nazwa.Replace("'", "''") & "'", "TNB_Nazwa", False, 0)
@@ -286,7 +286,7 @@ Partial Public Class Form1
 
                   If JK_Rejestry.Rejestr_Odczytaj("Czy grupować atrybuty <Tak/Nie>", False).ToString.Trim.ToUpper = "TAK" Then _Grupowanie = True
 
-                  Dim AtrybuatyPlaceoweNaPracownika As New JK_Bibliotekax_4.JK_Struktury.AtrybutyPlacowe_Class
+                  Dim AtrybutyPlacoweNaPracownika As New JK_Bibliotekax_4.JK_Struktury.AtrybutyPlacowe_Class
 
                   For Each row As DataRow In dt.Rows
                      If Mid(row("atrybut").ToString.Trim, 1, "błąd odszukania".Length) <> "błąd odszukania" Then
@@ -301,14 +301,14 @@ Partial Public Class Form1
                         Atrybut.Wartosc = CDbl(row("wartość").ToString.Replace(".", ","))
 
                         If _Grupowanie = True Then
-                           AtrybuatyPlaceoweNaPracownika.AtrybutyPlacowe_Dopisz_Wartosc(Atrybut, _Zaokr)
+                           AtrybutyPlacoweNaPracownika.AtrybutyPlacowe_Dopisz_Wartosc(Atrybut, _Zaokr)
                         Else
-                           AtrybuatyPlaceoweNaPracownika.AtrybutyPlacowe_AddNew(Atrybut)
+                           AtrybutyPlacoweNaPracownika.AtrybutyPlacowe_AddNew(Atrybut)
                         End If
                      End If
                   Next
 
-                  For Each Atrybut In AtrybuatyPlaceoweNaPracownika.AtrybutyPlacowe
+                  For Each Atrybut In AtrybutyPlacoweNaPracownika.AtrybutyPlacowe
                      _Licznik = _Licznik + 1
                      If _Licznik > 10 Then
                         System.Windows.Forms.Application.DoEvents()
@@ -397,7 +397,7 @@ Partial Public Class Form1
                      Kraje_Slownik.Add(_Kraj("Kra_Nazwa").Trim.ToUpper, _Kraj("Kra_Kod").Trim.ToUpper)
                   Next
 
-                  Dim AtrybuatyPlaceoweNaPracownika As New JK_Bibliotekax_4.JK_Struktury.AtrybutyPlacowe_Class
+                  Dim AtrybutyPlacoweNaPracownika As New JK_Bibliotekax_4.JK_Struktury.AtrybutyPlacowe_Class
 
                   Dim Pracownicy_Optima As DataTable = Tabela_Select("*, PRI_Kod as Pracownik", "CDN.Pracidx", "", "", False, 0)
 
@@ -531,7 +531,7 @@ Partial Public Class Form1
                      If InStr(CStr(R("dodatek")), "błąd odszukania mapowania składnika płacowego ") > 0 Then
                         JK_Bibliotekax_4.Module_JK_Funkcje.oo()
                         R("status") = ""
-                        GoTo nastepny_rekord_diety
+                        GoTo nastepny_rekord_dodatku
                      End If
 
                      Dim _Tabela_Pracownicy As DataTable
@@ -644,7 +644,7 @@ Partial Public Class Form1
                         R("status") = "pominięto!" & vbNewLine & "brak pracownika"
                      End If
 
-nastepny_rekord_diety:
+nastepny_rekord_dodatku:
                      Application.DoEvents()
                   Next
                End If

@@ -27,9 +27,9 @@ Partial Public Class Form1
             ' The empty first entry lets no list be selected.
             ComboBox_Lista.Items.Add("")
             ' Only active definitions of class 600 are offered.
-            Dim dt As System.Data.DataTable = Tabela_Select("DDf_Symbol", "CDN.DokDefinicje", " DDf_Nieaktywna = 0 and (DDf_Klasa = 600)  ", "", False, 0)
+            Dim Tabela As System.Data.DataTable = Tabela_Select("DDf_Symbol", "CDN.DokDefinicje", " DDf_Nieaktywna = 0 and (DDf_Klasa = 600)  ", "", False, 0)
 
-            For Each r As System.Data.DataRow In dt.Rows
+            For Each r As System.Data.DataRow In Tabela.Rows
 
                 ComboBox_Lista.Items.Add(r("DDf_Symbol"))
 
