@@ -1,4 +1,4 @@
-''' <summary>Jobs 6-11: reading each source and type into the grid, the mapping, and the readers' rules.</summary>
+''' <summary>Reading each source and type into the grid, the mapping, and the readers' rules.</summary>
 Public Class Czytanie_Tests
 
     Private Const Brak_Strefy As String = "błąd odszukania strefy pracy"

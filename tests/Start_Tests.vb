@@ -1,4 +1,4 @@
-''' <summary>Jobs 1-5: start, company switch, source and type, payroll list, the program's settings.</summary>
+''' <summary>Start, company switch, source and type, payroll list, the program's settings.</summary>
 Public Class Start_Tests
 
     <Fact>

@@ -1,4 +1,4 @@
-''' <summary>Jobs 12-17: "Rozpocznij import" for each type, its settings, and the demo refusal.</summary>
+''' <summary>"Rozpocznij import" for each type, its settings, and the demo refusal.</summary>
 Public Class Zapis_Tests
 
     ''' <summary>Reads Plik in the type chosen by Wybierz, then imports it with the licence flag set by the test.</summary>
